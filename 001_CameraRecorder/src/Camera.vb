@@ -348,7 +348,7 @@ Public Class Camera
                     _Connecte = True
                     Try
                         _RtspConnecte = False
-                        _Rtsp.OuvrirConnexion(_AdresseIp, 554, Syvivex.Connexion.TcpClient.EnumProtocole.Tcp)
+                        _Rtsp.OuvrirConnexion(_AdresseIp, 554)
                     Catch ex As Exception
                         TraceApp.Ecrire(ex)
                     End Try

@@ -1,4 +1,4 @@
-Imports Camera
+Imports CameraRecorder.Camera
 
 Public Class FormCameraControle
 

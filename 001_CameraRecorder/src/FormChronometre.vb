@@ -294,7 +294,7 @@ Public Class FormChronometre
                 ' Once connected, the line state request is sent; its answer raises EtatRecu,
                 ' which is what marks the test as successful.
                 If _Chronometre.Connexion = Syvivex.Chronometre.Systeme.EnumConnexion.Connecte Then
-                    _Chronometre.EnvoyerCommande(Syvivex.Chronometre.Systeme.EnumCommande.EtatLigneTout, Nothing)
+                    _Chronometre.EnvoyerCommande(Syvivex.Chronometre.Systeme.EnumCommande.Etat, Nothing)
                 End If
             End If
         Catch ex As Exception

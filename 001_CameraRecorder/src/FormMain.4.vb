@@ -4,6 +4,7 @@ Imports System.Drawing.Text
 Imports System.Threading
 Imports System.Text
 Imports Syvivex.Fonctions
+Imports Syvivex.Fonctions.Conversion
 
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
@@ -158,17 +159,17 @@ Partial Public Class FormMain
 
         ' In virtual mode the row index is used directly as the index of the filtered record. A
         ' missing record yields an empty cell.
-        Enregistrement = Me.FichierCamera.Item(e.RowIndex)
+        Enregistrement = Me.FichierCamera(e.RowIndex)
         If Enregistrement IsNot Nothing Then
             Select Case e.ColumnIndex
                 Case colType.Index
                     ' When several flags are set, the icon follows this order: photocell, then
                     ' transponder, then bookmark.
-                    If (Enregistrement.Flag And FichierCamera.EnregistrementFlag.Photocellule) <> 0 Then
+                    If (Enregistrement.Flag And FichierCamera.Enregistrement.EnumFlag.Photocellule) <> 0 Then
                         e.Value = _ImagePhotocellule
-                    ElseIf (Enregistrement.Flag And FichierCamera.EnregistrementFlag.Transpondeur) <> 0 Then
+                    ElseIf (Enregistrement.Flag And FichierCamera.Enregistrement.EnumFlag.Transpondeur) <> 0 Then
                         e.Value = _ImageTranspondeur
-                    ElseIf (Enregistrement.Flag And FichierCamera.EnregistrementFlag.Signet) <> 0 Then
+                    ElseIf (Enregistrement.Flag And FichierCamera.Enregistrement.EnumFlag.Signet) <> 0 Then
                         e.Value = _ImageSignet
                     Else
                         e.Value = Nothing
@@ -276,21 +277,21 @@ Partial Public Class FormMain
             If chkSignet.Checked Then
                 ' Filtre is a bit mask. Each box sets or clears only its own flag, and the others
                 ' are left as they are.
-                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre Or FichierCamera.EnregistrementFlag.Signet
+                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre Or FichierCamera.Enregistrement.EnumFlag.Signet
             Else
-                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre And Not FichierCamera.EnregistrementFlag.Signet
+                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre And Not FichierCamera.Enregistrement.EnumFlag.Signet
             End If
         ElseIf sender Is chkPhotocellule Then
             If chkPhotocellule.Checked Then
-                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre Or FichierCamera.EnregistrementFlag.Photocellule
+                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre Or FichierCamera.Enregistrement.EnumFlag.Photocellule
             Else
-                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre And Not FichierCamera.EnregistrementFlag.Photocellule
+                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre And Not FichierCamera.Enregistrement.EnumFlag.Photocellule
             End If
         Else
             If chkTranspondeur.Checked Then
-                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre Or FichierCamera.EnregistrementFlag.Transpondeur
+                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre Or FichierCamera.Enregistrement.EnumFlag.Transpondeur
             Else
-                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre And Not FichierCamera.EnregistrementFlag.Transpondeur
+                Me.FichierCamera.Filtre = Me.FichierCamera.Filtre And Not FichierCamera.Enregistrement.EnumFlag.Transpondeur
             End If
         End If
 
@@ -450,7 +451,7 @@ Partial Public Class FormMain
         End If
 
         For IndexEnregistrement = 0 To Me.FichierCamera.NombreEnregistrementsFiltres - 1
-            If _EnregistrementsFiltresSelection.Contains(Me.FichierCamera.Item(IndexEnregistrement).GetHashCode) Then
+            If _EnregistrementsFiltresSelection.Contains(Me.FichierCamera(IndexEnregistrement).GetHashCode) Then
                 dgvEnregistrementsFiltres.Rows(IndexEnregistrement).Selected = True
 
                 ' With an ascending sort the first selected row is kept as the scroll target. With
@@ -671,10 +672,10 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub AppliquerOptionsChronometre()
-        Chronometre.TempsTranspondeursManques(Syvivex.Transpondeur.EnumTypeTranspondeur.STA) = Me.Parametres.DifferenceSTA
-        Chronometre.TempsTranspondeursManques(Syvivex.Transpondeur.EnumTypeTranspondeur.BOX) = Me.Parametres.DifferenceBOX
+        Chronometre.TempsTranspondeursManques(Syvivex.Chronometre.Systeme.EnumCanalSyvivex.STA) = Me.Parametres.DifferenceSTA
+        Chronometre.TempsTranspondeursManques(Syvivex.Chronometre.Systeme.EnumCanalSyvivex.BOX) = Me.Parametres.DifferenceBOX
         ' Every transponder type after BOX, up to 17 inclusive, shares the DifferenceBXX delay.
-        For IndexType As Integer = Syvivex.Transpondeur.EnumTypeTranspondeur.BOX + 1 To 17
+        For IndexType As Integer = Syvivex.Chronometre.Systeme.EnumCanalSyvivex.BOX + 1 To 17
             Chronometre.TempsTranspondeursManques(IndexType) = Me.Parametres.DifferenceBXX
         Next
         Chronometre.DetecterTranspondeursManques = Me.Parametres.EnregistrementSiTranspondeurManque
@@ -682,13 +683,13 @@ Partial Public Class FormMain
     End Sub
 
     Private Sub AfficherConnexionChronometre()
-        If Chronometre.Connexion = Syvivex.Chronometre.Systeme.EnumConnexion.Ouvert Then
+        If Chronometre.Connexion = Syvivex.Chronometre.Systeme.EnumConnexion.Connecte Then
             tsslChronometre.Image = My.Resources.Valide16x16
             tsslChronometreValeur.Text = Me.Parametres.ChronometreConnexion.ToString(False) & " (" & My.Resources.lang.Connecte & ")"
         Else
             tsslChronometre.Image = My.Resources.Invalide16x16
 
-            If Chronometre.Connexion = Syvivex.Chronometre.Systeme.EnumConnexion.Fermer Then
+            If Chronometre.Connexion = Syvivex.Chronometre.Systeme.EnumConnexion.Deconnecte Then
                 tsslChronometreValeur.Text = Me.Parametres.ChronometreConnexion.ToString(False) & " (" & My.Resources.lang.Deconnecte & ")"
             Else
                 tsslChronometreValeur.Text = Me.Parametres.ChronometreConnexion.ToString(False) & " (" & My.Resources.lang.ConnexionEnCours & ")"

@@ -1,7 +1,7 @@
 #Region "Imports"
 
 Imports System.Threading
-Imports Camera
+Imports CameraRecorder.Camera
 
 Imports Syvivex
 Imports Syvivex.General

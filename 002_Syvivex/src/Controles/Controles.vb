@@ -479,9 +479,9 @@ Namespace Controles
             Return RectangleOnglet
         End Function
 
-        Private Function ObtenirRectangleImageTexte(ByVal Index As Integer, ByRef RectangleImage As Rectangle, ByRef RectangleTexte As Rectangle) As Image
+        Private Function ObtenirRectangleImageTexte(ByVal Index As Integer, ByRef RectangleImage As Rectangle, ByRef RectangleTexte As Rectangle) As Drawing.Image
             Dim RectangleOnglet As Rectangle = ObtenirRectangleOnglet(Index)
-            Dim new_Image As Image = Nothing
+            Dim new_Image As Drawing.Image = Nothing
             Dim H, W As Integer
 
             If ImageList IsNot Nothing Then
@@ -553,7 +553,7 @@ Namespace Controles
             Dim SolidBrush As SolidBrush = Nothing
             Dim FormeOnglet As GraphicsPath = Nothing
             Dim FormeBordureOnglet As GraphicsPath = Nothing
-            Dim ImageOnglet As Image
+            Dim ImageOnglet As Drawing.Image
             Dim RepeteBrush As LinearGradientBrush = Nothing
             Dim StringFormat As StringFormat = Nothing
 

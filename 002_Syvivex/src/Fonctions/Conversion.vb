@@ -135,7 +135,7 @@ Namespace Fonctions
                     Else
                         Return Temps.ToString("hh")
                     End If
-                Case "hh:mm:ss.fff", "[h]h:mm:ss.fff"
+                Case "hh:mm:ss.fff", "[h]h:mm:ss.fff", "hh\:mm\:ss\.fff"
                     ' The hours field cannot show a span of a day or more, so it becomes the whole
                     ' total hours instead: 1.02:03:04.5 gives "26:03:04.500".
                     If Temps.Days = 0 Then

@@ -1,5 +1,5 @@
 Namespace Chronometre
-Public Class PassageEventArgs
+Public Class EventArgsPassage
   Inherits EventArgs
 
   Public Canal As Byte = 0

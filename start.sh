@@ -1,0 +1,14 @@
+#!/usr/bin/env bash
+# Builds and starts CameraRecorder under Mono, with the stand-ins of the devices that are not here.
+# The first start copies 001_CameraRecorder/Settings.xml (camera and devices on 127.0.0.1) into
+# the data folder, Mono's CommonApplicationData/Syvivex/CameraRecorder.
+set -eu
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build CameraRecorder.slnx -nologo -v q
+DATA=/usr/share/Syvivex/CameraRecorder
+mkdir -p "$DATA"
+[ -f "$DATA/Settings.xml" ] || cp 001_CameraRecorder/Settings.xml "$DATA/Settings.xml"
+PIDS=()
+trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; done' EXIT
+mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe
