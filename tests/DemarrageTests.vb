@@ -1,0 +1,64 @@
+Imports System.IO
+Imports System.Reflection
+Imports Syvivex.Fonctions
+
+Public Class DemarrageTests
+
+    ''' <summary>
+    ''' Fait tourner les messages jusqu'à ce que la condition soit vraie (ou le délai passé). Les
+    ''' boîtes de message qui s'ouvrent entre-temps sont fermées (réponse par défaut).
+    ''' </summary>
+    Friend Shared Function Attendre(ByVal Condition As Func(Of Boolean), ByVal DelaiMs As Integer) As Boolean
+        Dim Fin As DateTime = DateTime.Now.AddMilliseconds(DelaiMs)
+        Using Minuterie As New Timer With {.Interval = 100}
+            AddHandler Minuterie.Tick, Sub(s, e)
+                                           For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                               If f.GetType().Name.Contains("MessageBox") Then f.Close()
+                                           Next
+                                       End Sub
+            Minuterie.Start()
+            While Not Condition() AndAlso DateTime.Now < Fin
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+        End Using
+        Return Condition()
+    End Function
+
+    <Fact>
+    Public Sub DemarrageParLEcranAProposPuisFenetrePrincipale()
+        Dim Donnees As String = Fichier.ObtenirRepertoireData()
+        Dim FichierParametres As String = Path.Combine(Donnees, "Settings.xml")
+        Dim FichierCam As String = Path.Combine(Path.GetTempPath(), "demarrage-" & Guid.NewGuid().ToString("N") & ".cam")
+        File.WriteAllText(FichierParametres, "<?xml version=""1.0""?><Parametres><FichierCamera>" & FichierCam & "</FichierCamera><AdresseIp>127.0.0.1</AdresseIp><ImagesSeconde>7</ImagesSeconde></Parametres>")
+
+        Dim Splash As CameraRecorder.FormAPropos = CameraRecorder.My.MyProject.Forms.FormAPropos
+        Splash.Show()
+        Try
+            ' Fondu, 3 s d'affichage, puis la fenêtre principale et le fondu de fermeture.
+            Assert.True(Attendre(Function() Splash.IsDisposed OrElse Not Splash.Visible, 15000))
+            Dim Principale As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.m_FormMain
+            Assert.NotNull(Principale)
+            Assert.True(Principale.Visible)
+            Assert.Equal(7, Principale.Parametres.ImagesSeconde)
+            Assert.True(Principale.FichierCamera.EstOuvert)
+            Assert.True(File.Exists(FichierCam))
+            ' Pas de dongle : version de démonstration, enregistrement impossible.
+            Assert.NotEqual(0, CameraRecorder.ModuleDris.Dris.ret_code)
+            Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, Principale.tslLicence.Text)
+            Assert.False(Principale.tsmiEnregistrer.Enabled)
+
+            ' Quitter écrit les paramètres.
+            File.Delete(FichierParametres)
+            GetType(CameraRecorder.FormMain).GetMethod("FormMain_FormClosing", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Principale, New Object() {Principale, New FormClosingEventArgs(CloseReason.ApplicationExitCall, False)})
+            Assert.Contains("<ImagesSeconde>7</ImagesSeconde>", File.ReadAllText(FichierParametres))
+            Principale.Dispose()
+        Finally
+            If Not Splash.IsDisposed Then Splash.Dispose()
+            For Each f In New String() {FichierCam, Path.ChangeExtension(FichierCam, ".dat")}
+                If File.Exists(f) Then File.Delete(f)
+            Next
+        End Try
+    End Sub
+
+End Class
