@@ -34,6 +34,7 @@ Public MustInherit Class BancFormMain
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        F.dgvEnregistrementsFiltres.ClearSelection()
         F.FichierCamera.Fermer()
         CameraRecorder.My.MyProject.Forms.FormMain = Nothing
         CameraRecorder.My.MyProject.Forms.FormAPropos = Nothing
@@ -61,6 +62,7 @@ Public MustInherit Class BancFormMain
         For Ms As Integer = De To A Step 100
             F.FichierCamera.EnregistrerImagesRecues({Image(T0.AddMilliseconds(Ms))})
         Next
+        F.AfficherInfoImages()      ' comme Timer1s pendant l'enregistrement
         Application.DoEvents()
     End Sub
 
