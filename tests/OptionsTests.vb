@@ -35,13 +35,20 @@ Public Class OptionsTests
         Filmer(0, 100)
         F.FichierCamera.DateHeureSynchronisation = T0
         Dim PendantDialogue As DateTime
+        Dim Affiche As String = ""
         Dialogue(Of FormSynchronisation)(F.tsmiSynchronisation, Sub(Fenetre)
                                                                     Fenetre.tsSynchronisationManuelle.Value = TimeSpan.FromSeconds(5)
                                                                     Fenetre.btSynchronisationManuelle.PerformClick()
                                                                     PendantDialogue = F.FichierCamera.DateHeureSynchronisation
+                                                                    For i As Integer = 1 To 6
+                                                                        Threading.Thread.Sleep(50)
+                                                                        Application.DoEvents()
+                                                                    Next
+                                                                    Affiche = Fenetre.lblTempsEcouleValeur.Text
                                                                     Fenetre.btAnnuler.PerformClick()
                                                                 End Sub)
         Assert.InRange(DateTime.Now.Subtract(PendantDialogue).TotalSeconds, 5, 7)
+        Assert.Matches("^00:00:0[5-7]\.\d{3}$", Affiche)
         Assert.Equal(T0, F.FichierCamera.DateHeureSynchronisation)
     End Sub
 
