@@ -14,8 +14,9 @@ if [ -z "${DISPLAY:-}" ]; then
   sleep 1
 fi
 set -o pipefail
+SUMMARY=$(mktemp)
 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-  "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none "$@" | tee /tmp/xunit-summary.txt
+  "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none "$@" | tee "$SUMMARY"
 # The plain closing line: passed = total - errors - failed - skipped.
-sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/xunit-summary.txt |
+sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$SUMMARY" |
   awk '{ printf "%d passed, %d failed, %d skipped\n", $1-$2-$3-$4, $2+$3, $4 }'
