@@ -373,7 +373,7 @@ Namespace Controles
                     ' Pour saisir la valeur entière, déplacer les chiffres vers la gauche dans la valeur saisie
                     ' Les deux premiers ne sont perdus dans le nirvana, mais comme on n'en a besoin après, ce
                     ' n'est pas un problème
-                    _Nombre = _Nombre Mod 100 * 10 + Chiffre
+                    _Nombre = (_Nombre Mod 100) * 10 + Chiffre
                     ' Starting over from the typed digit keeps the field within 0 to 255 and lets
                     ' a newly entered field be retyped from its first digit.
                     If _ResetNombreSaisie OrElse _Nombre > 255 Then
