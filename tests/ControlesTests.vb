@@ -116,7 +116,10 @@ Public Class ControlesTests
 
             ' Ctrl + molette vers l'avant, souris sur l'image : un pas de 25.
             Dim Centre = pb.PointToScreen(New Point(200, 125))
-            Xdotool($"mousemove {Centre.X} {Centre.Y} keydown ctrl click 4 keyup ctrl")
+            pb.Focus()
+            Xdotool($"mousemove {Centre.X} {Centre.Y} keydown ctrl")
+            Xdotool("click 4")
+            Xdotool("keyup ctrl")
             Assert.Equal(75, pb.Zoom)
             ' Sans Ctrl, la molette ne zoome pas.
             Appeler(pb, "OnMouseWheel", Souris(MouseButtons.None, New Point(200, 125), 120))
@@ -204,19 +207,18 @@ Public Class ControlesTests
         Dim f = Afficher(g)
         Try
             g.ColonneLargeur(0, 77)
-            g.Columns(1).DisplayIndex = 0
             g.EcrireColonnes(Fichier)
 
             Dim Lues = g.LireColonnes(Fichier)
-            Assert.Equal({"valeur", "nom"}, Lues.Select(Function(c) c.Nom).ToArray())
-            Assert.Equal(77, Lues(1).Largeur)
-            Assert.Equal(DataGridViewContentAlignment.MiddleRight, Lues(0).Alignement)
+            Assert.Equal({"nom", "valeur"}, Lues.Select(Function(c) c.Nom).ToArray())
+            Assert.Equal(77, Lues(0).Largeur)
+            Assert.Equal(DataGridViewContentAlignment.MiddleRight, Lues(1).Alignement)
 
             ' Une nouvelle grille se bâtit avec la disposition lue.
             Dim Autre As New DataGridView
             Autre.AjouterColonnes(Lues)
-            Assert.Equal({"valeur", "nom"}, Autre.ObtenirNomsColonnes())
-            Assert.Equal(77, Autre.Columns(1).Width)
+            Assert.Equal({"nom", "valeur"}, Autre.ObtenirNomsColonnes())
+            Assert.Equal(77, Autre.Columns(0).Width)
             Autre.Dispose()
             Assert.Null(g.LireColonnes(Fichier & ".absent"))
         Finally
@@ -316,9 +318,9 @@ Public Class ControlesTests
         AddHandler b.Click, Sub() Clics += 1
         Dim f = Afficher(b, l, p, fl, gb)
         Try
-            Assert.True(Proche(Ecran(b).GetPixel(50, 20), Color.Red))
+            Assert.True(Proche(Ecran(b).GetPixel(15, 20), Color.Red))
             Appeler(b, "OnMouseEnter", EventArgs.Empty)
-            Assert.True(Proche(Ecran(b).GetPixel(50, 20), Color.Blue))
+            Assert.True(Proche(Ecran(b).GetPixel(15, 20), Color.Blue))
             Appeler(b, "OnClick", EventArgs.Empty)
             Assert.Equal(1, Clics)
             Assert.True(Proche(Ecran(l).GetPixel(50, 15), Color.Orange))

@@ -6,7 +6,7 @@ Namespace Controles
     ''' control's font.
     ''' </summary>
     Public Class FontComboBox
-        Inherits ComboBox
+        Inherits System.Windows.Forms.ComboBox
 
 #Region "Propriétés"
 
