@@ -949,7 +949,8 @@ Public Class FichierCamera
 	Public Function RechercherImage(ByVal Temps As TimeSpan) As Recherche
 
 		If _Enregistrements.Count > 1 Then
-			Return RechercherImage(DateHeureSynchronisation.Add(Temps))
+			' Same reference as ObtenirTempsEcoule: the first image when not synchronised.
+			Return RechercherImage(If(DateHeureSynchronisation <> DateTime.MinValue, DateHeureSynchronisation, DateHeureDebut).Add(Temps))
 		Else
 			Return Nothing
 		End If

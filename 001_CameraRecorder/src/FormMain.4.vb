@@ -141,7 +141,8 @@ Partial Public Class FormMain
     Private Sub tbIndexImage_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbIndexImage.MouseWheel
         ' WinForms passes a HandledMouseEventArgs for the wheel. Marking it handled stops the
         ' TrackBar's own wheel scrolling, so only DefilementSouris moves the position.
-        CType(e, HandledMouseEventArgs).Handled = True
+        ' Mono passes a plain MouseEventArgs.
+        If TypeOf e Is HandledMouseEventArgs Then CType(e, HandledMouseEventArgs).Handled = True
         DefilementSouris(e.Delta)
     End Sub
 
