@@ -478,6 +478,8 @@ Public Class FichierCamera
 			End If
 
 		Catch ex As Exception
+			' A refused file is not left half open.
+			Fermer()
 			Throw
 		End Try
 

@@ -415,6 +415,8 @@ Partial Public Class FormMain
             ' The saved filter is assigned before the file is opened.
             Me.FichierCamera.Filtre = Me.Parametres.FiltrerEnregistrement
             Me.FichierCamera.Ouvrir(Me.Parametres.FichierCamera, Mode)
+            ' The image found in the previous file is dropped with it.
+            Me.Recherche = Nothing
             AppliquerOptionsCamera()
             AfficherInfoFichier()
             ActiverMenuSignetSupprimer()
