@@ -161,10 +161,11 @@ Public Class FichierCameraTests : Implements IDisposable
             Assert.True(File.Exists(Renomme))
             RepondreMessageBox(DialogResult.Yes)
             f.tsmiSupprimer.PerformClick()
-            FichierDefaut = f.Parametres.FichierCamera
+            ' Seul un fichier par défaut ouvert par ce test est effacé à la fin.
+            If f.FichierCamera.EstOuvert Then FichierDefaut = f.Parametres.FichierCamera
             Assert.False(File.Exists(Renomme) OrElse File.Exists(Path.ChangeExtension(Renomme, ".dat")))
+            Assert.True(File.Exists(FichierDefaut))
             Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Path.GetDirectoryName(FichierDefaut))
-            Assert.True(f.FichierCamera.EstOuvert AndAlso File.Exists(FichierDefaut))
             Assert.StartsWith(FichierDefaut & " - ", f.Text)
         Finally
             FermerFormMain(f)
