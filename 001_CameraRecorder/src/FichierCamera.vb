@@ -478,6 +478,8 @@ Public Class FichierCamera
 			End If
 
 		Catch ex As Exception
+			' A refused file is not left half open.
+			Fermer()
 			Throw
 		End Try
 
@@ -949,7 +951,8 @@ Public Class FichierCamera
 	Public Function RechercherImage(ByVal Temps As TimeSpan) As Recherche
 
 		If _Enregistrements.Count > 1 Then
-			Return RechercherImage(DateHeureSynchronisation.Add(Temps))
+			' Same reference as ObtenirTempsEcoule: the first image when not synchronised.
+			Return RechercherImage(If(DateHeureSynchronisation <> DateTime.MinValue, DateHeureSynchronisation, DateHeureDebut).Add(Temps))
 		Else
 			Return Nothing
 		End If
