@@ -13,6 +13,12 @@ if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:91
   sleep 1
 fi
+# Stand-ins of the timing device: Syvivex 19200 on UDP 2021 (program on 2022) with its network
+# module on TCP 9999, and the line protocol 5 on TCP 2026.
+STUB="$ROOT/stubs/ChronometreStub/bin/Debug/net48/ChronometreStub.exe"
+mono "$STUB" -p 2 -u 2021 -a 2022 -t 2023 -m 9999 </dev/null >/tmp/chrono-stub-2.log 2>&1 & PIDS+=($!)
+mono "$STUB" -p 5 -u 2024 -a 2025 -t 2026 -m 2027 </dev/null >/tmp/chrono-stub-5.log 2>&1 & PIDS+=($!)
+sleep 1
 set -o pipefail
 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none "$@" | tee /tmp/xunit-summary.txt

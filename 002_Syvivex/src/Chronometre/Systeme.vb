@@ -2403,7 +2403,7 @@ Public Class Systeme
                                 If Valeurs.Length = 4 Then
                                     Dim NombreBits As Integer = 0
                                     For Index = Valeurs.Length - 1 To 0 Step -1
-                                        If Valeurs(Index) = "255" Then
+                                        If Valeurs(Index) = "0" Then
                                             NombreBits = NombreBits + 8
                                         Else
                                             Exit For
