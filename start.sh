@@ -11,4 +11,7 @@ mkdir -p "$DATA"
 [ -f "$DATA/Settings.xml" ] || cp 001_CameraRecorder/Settings.xml "$DATA/Settings.xml"
 PIDS=()
 trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; done' EXIT
+# Timing device: Syvivex 19200 on UDP 2009 (program on 2008), network module on TCP 9999, a
+# transponder and a photocell passage every 5 s in time of day.
+mono stubs/ChronometreStub/bin/Debug/net48/ChronometreStub.exe -p 2 -u 2009 -a 2008 -t 2010 -m 9999 -i 5 -j </dev/null & PIDS+=($!)
 mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe
