@@ -11,4 +11,7 @@ mkdir -p "$DATA"
 [ -f "$DATA/Settings.xml" ] || cp 001_CameraRecorder/Settings.xml "$DATA/Settings.xml"
 PIDS=()
 trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; done' EXIT
+# Stand-in for the IP camera (HTTP 127.0.0.1:80, RTSP 127.0.0.1:554), user and password of the
+# program's default settings (Parametres.vb).
+mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER & PIDS+=($!)
 mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe
