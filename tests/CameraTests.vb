@@ -1,0 +1,213 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports CameraRecorder
+Imports CameraRecorder.My.Resources
+
+''' <summary>
+''' Caméra IP : le stand-in stubs/CameraStub (démarré par tests/run.sh sur 127.0.0.1:80 et 554,
+''' utilisateur root et mot de passe des paramètres par défaut). Son adresse MAC n'est pas dans la
+''' liste de FormMain : la vidéo est demandée par les tests eux-mêmes (Camera.LireVideoMjpg).
+''' </summary>
+Public Class CameraTests
+
+    Private Const MOT_PASSE As String = "PASSWORD_PLACEHOLDER"
+
+    ''' <summary>
+    ''' Ferme chaque boîte de message dès qu'elle s'ouvre et garde son titre et son texte.
+    ''' </summary>
+    Private Class BoitesMessage
+        Implements IDisposable
+        Public ReadOnly Textes As New List(Of String)
+        Private WithEvents _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
+
+        Public Sub New()
+            _Timer.Start()
+        End Sub
+
+        Private Sub _Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Timer.Tick
+            For Each Form As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                If Form.GetType().Name.Contains("MessageBox") Then
+                    Textes.Add(Form.Text & " : " & String.Join(" ", Form.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) CStr(c.GetValue(Form)))))
+                    Form.Close()
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Timer.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal DelaiMs As Integer = 10000) As Boolean
+        Dim Chrono As Stopwatch = Stopwatch.StartNew()
+        While Not Condition() AndAlso Chrono.ElapsedMilliseconds < DelaiMs
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+        Return Condition()
+    End Function
+
+    ''' <summary>
+    ''' La fenêtre principale (instance par défaut, celle que les dialogues utilisent), ses
+    ''' paramètres pointés sur le stand-in et un fichier caméra temporaire.
+    ''' </summary>
+    Private Shared Function OuvrirFormMain() As FormMain
+        Dim Main As FormMain = CameraRecorder.My.MyProject.Forms.FormMain
+        With Main.Parametres
+            .AdresseIp = "127.0.0.1"
+            .Utilisateur = "root"
+            .MotPasse = MOT_PASSE
+            .Resolution = ""
+            .FichierCamera = Path.Combine(Path.GetTempPath(), "CameraTests-" & Guid.NewGuid().ToString("N") & ".cam")
+        End With
+        Main.Show()
+        Application.DoEvents()
+        Return Main
+    End Function
+
+    Private Shared Sub FermerFormMain(ByVal Main As FormMain)
+        Main.Camera.FermerConnexion()
+        Main.FichierCamera.Fermer()
+        File.Delete(Main.Parametres.FichierCamera)
+        ' Dispose sans Close : pas de question "quitter ?".
+        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+    End Sub
+
+    <Fact>
+    Public Sub ConnexionCameraResolutionsPuisCameraNonValide()
+        Dim FichierParametres As String = Path.Combine(Syvivex.Fonctions.Fichier.ObtenirRepertoireData(), "Settings.xml")
+        Dim Sauvegarde As Byte() = If(File.Exists(FichierParametres), File.ReadAllBytes(FichierParametres), Nothing)
+        Dim Main As FormMain = OuvrirFormMain()
+        Dim Etats As New List(Of String)
+        Dim Pilote As New System.Windows.Forms.Timer With {.Interval = 100}
+        Try
+            Using Boites As New BoitesMessage
+                AddHandler Main.tsslCameraValeur.TextChanged, Sub() Etats.Add(Main.tsslCameraValeur.Text)
+                ' Le dialogue est modal : dès que le bouton Résolution a rempli la liste depuis la
+                ' caméra, on choisit 320x240 et on valide.
+                AddHandler Pilote.Tick, Sub()
+                                            Dim Dialogue As FormCamera = Application.OpenForms.OfType(Of FormCamera).FirstOrDefault()
+                                            If Dialogue IsNot Nothing AndAlso Dialogue.cbResolution.Items.Count = 3 Then
+                                                Dialogue.cbResolution.SelectedItem = "320x240"
+                                                Dialogue.btOK.PerformClick()
+                                            End If
+                                        End Sub
+                Pilote.Start()
+                Main.tsmiConnexionCamera.PerformClick()
+
+                Assert.Equal("320x240", Main.Parametres.Resolution)
+                Assert.True(Attendre(Function() Boites.Textes.Count > 0))
+                Assert.Contains(lang.MessageCameraNonValide, Boites.Textes(0))
+                Assert.Equal("127.0.0.1 (" & lang.ConnexionEnCours & ")", Etats.First())
+                Assert.Equal("127.0.0.1 (" & lang.Deconnecte & ")", Etats.Last())
+                Assert.False(Main.Camera.Connecte)
+            End Using
+        Finally
+            Pilote.Dispose()
+            FermerFormMain(Main)
+            If Sauvegarde IsNot Nothing Then File.WriteAllBytes(FichierParametres, Sauvegarde)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VideoDirecteImagesEtBandePassante()
+        Dim Main As FormMain = OuvrirFormMain()
+        Try
+            Main.Camera.Connexion("127.0.0.1", "root", MOT_PASSE)
+            Main.Camera.LireVideoMjpg(10, 30, "320x240")
+            Main.Timer1s.Start()
+
+            Assert.True(Attendre(Function() Main.pbImage.Image IsNot Nothing AndAlso Val(Main.tsslImagesParSecondeValeur.Text) > 0))
+            Assert.True(Main.tsbDirect.Checked)
+            Assert.Equal("127.0.0.1 (" & lang.Connecte & ")", Main.tsslCameraValeur.Text)
+            Assert.Equal(New Size(320, 240), Main.pbImage.Image.Size)
+            Assert.Matches("^[0-9.,]+ Ko/s$", Main.tsslBandePassanteValeur.Text)
+            Assert.NotEqual("0.00 Ko/s", Main.tsslBandePassanteValeur.Text)
+            ' L'image affichée suit les images reçues.
+            Dim Image As Image = Main.pbImage.Image
+            Assert.True(Attendre(Function() Main.pbImage.Image IsNot Image))
+        Finally
+            FermerFormMain(Main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VideoMauvaisMotPasseMessageCodeHttp()
+        Dim Main As FormMain = OuvrirFormMain()
+        Try
+            Using Boites As New BoitesMessage
+                Main.Camera.Connexion("127.0.0.1", "root", "mauvais")
+                Main.Camera.LireVideoMjpg(5, 30)
+
+                Assert.True(Attendre(Function() Boites.Textes.Count > 0))
+                Assert.Contains(lang.MessageErreurReponseCamera, Boites.Textes(0))
+                Assert.Contains("401 ""Unauthorized""", Boites.Textes(0))
+                Assert.False(Main.Camera.Connecte)
+            End Using
+        Finally
+            FermerFormMain(Main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ControleCameraChaqueCommandeAttendLaReponse()
+        Dim Main As FormMain = OuvrirFormMain()
+        Try
+            Using Boites As New BoitesMessage
+                Main.Camera.Connexion("127.0.0.1", "root", MOT_PASSE)
+                Main.tsmiControleCamera.PerformClick()
+                Dim Controle As FormCameraControle = CameraRecorder.My.MyProject.Forms.m_FormCameraControle
+                Dim Cliquer = Sub(Bouton As Button)
+                                  Bouton.PerformClick()
+                                  Assert.True(Controle.AttenteReponseCamera)
+                                  Assert.True(Attendre(Function() Not Controle.AttenteReponseCamera))
+                              End Sub
+
+                For Each Bouton As Button In {Controle.btHaut, Controle.btBas, Controle.btGauche, Controle.btDroite}
+                    Cliquer(Bouton)
+                Next
+                For Index As Integer = 0 To Controle.cbCommande.Items.Count - 1
+                    Controle.cbCommande.SelectedIndex = Index
+                    Cliquer(Controle.btPlus)
+                    Cliquer(Controle.btMoins)
+                    If Controle.btAutomatique.Visible Then Cliquer(Controle.btAutomatique)
+                Next
+                Application.DoEvents()
+                ' Une requête que la caméra refuse donnerait un message d'erreur.
+                Assert.Empty(Boites.Textes)
+                Controle.Close()
+                Assert.False(Main.tsmiControleCamera.Checked)
+            End Using
+        Finally
+            FermerFormMain(Main)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DetectionMouvementRectanglesEtHeure()
+        Dim Main As FormMain = OuvrirFormMain()
+        Dim Detections As New List(Of Camera.EventArgsDetectionMouvement)
+        Try
+            AddHandler Main.Camera.DetectionMouvement, Sub(s, e)
+                                                           SyncLock Detections
+                                                               Detections.Add(e)
+                                                           End SyncLock
+                                                       End Sub
+            Main.Camera.Connexion("127.0.0.1", "root", MOT_PASSE)
+            Main.Camera.LireVideoMjpg(5, 30)
+
+            Assert.True(Attendre(Function() Detections.Count >= 2, 15000))
+            Assert.Equal(Syvivex.Connexion.TcpClient.EnumConnexion.Connecte, Main.Camera.DetectionMouvementConnecte)
+            Dim Detection As Camera.EventArgsDetectionMouvement = Detections(1)
+            Dim Rectangle As RectangleF = Assert.Single(Detection.Rectangles)
+            Assert.Equal(0.2F, Rectangle.Width, 3)
+            Assert.Equal(0.25F, Rectangle.Height, 3)
+            Assert.InRange(Rectangle.Left, 0.05F, 0.75F)
+            Assert.InRange(Detection.DateHeure, Date.Now.AddSeconds(-20), Date.Now.AddSeconds(1))
+        Finally
+            FermerFormMain(Main)
+        End Try
+    End Sub
+
+End Class
