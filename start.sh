@@ -14,4 +14,7 @@ trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; 
 # Timing device: Syvivex 19200 on UDP 2009 (program on 2008), network module on TCP 9999, a
 # transponder and a photocell passage every 5 s in time of day.
 mono stubs/ChronometreStub/bin/Debug/net48/ChronometreStub.exe -p 2 -u 2009 -a 2008 -t 2010 -m 9999 -i 5 -j </dev/null & PIDS+=($!)
+# Stand-in for the IP camera (HTTP 127.0.0.1:80, RTSP 127.0.0.1:554), user and password of the
+# program's default settings (Parametres.vb).
+mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER & PIDS+=($!)
 mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe

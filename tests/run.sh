@@ -18,6 +18,9 @@ fi
 STUB="$ROOT/stubs/ChronometreStub/bin/Debug/net48/ChronometreStub.exe"
 mono "$STUB" -p 2 -u 2021 -a 2022 -t 2023 -m 9999 </dev/null >/tmp/chrono-stub-2.log 2>&1 & PIDS+=($!)
 mono "$STUB" -p 5 -u 2024 -a 2025 -t 2026 -m 2027 </dev/null >/tmp/chrono-stub-5.log 2>&1 & PIDS+=($!)
+# Stand-in for the IP camera (HTTP 127.0.0.1:80, RTSP 127.0.0.1:554), user and password of the
+# program's default settings.
+mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER >/tmp/CameraStub-tests.log 2>&1 & PIDS+=($!)
 sleep 1
 set -o pipefail
 SUMMARY=$(mktemp)
