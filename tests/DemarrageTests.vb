@@ -32,6 +32,9 @@ Public Class DemarrageTests
         Dim FichierCam As String = Path.Combine(Path.GetTempPath(), "demarrage-" & Guid.NewGuid().ToString("N") & ".cam")
         File.WriteAllText(FichierParametres, "<?xml version=""1.0""?><Parametres><FichierCamera>" & FichierCam & "</FichierCamera><AdresseIp>127.0.0.1</AdresseIp><ImagesSeconde>7</ImagesSeconde></Parametres>")
 
+        ' Démarrage comme le programme : pas encore de fenêtre principale.
+        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        CameraRecorder.My.MyProject.Forms.FormAPropos = Nothing
         Dim Splash As CameraRecorder.FormAPropos = CameraRecorder.My.MyProject.Forms.FormAPropos
         Splash.Show()
         Try
@@ -52,8 +55,8 @@ Public Class DemarrageTests
             File.Delete(FichierParametres)
             GetType(CameraRecorder.FormMain).GetMethod("FormMain_FormClosing", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Principale, New Object() {Principale, New FormClosingEventArgs(CloseReason.ApplicationExitCall, False)})
             Assert.Contains("<ImagesSeconde>7</ImagesSeconde>", File.ReadAllText(FichierParametres))
-            Principale.Dispose()
         Finally
+            CameraRecorder.My.MyProject.Forms.FormMain = Nothing
             If Not Splash.IsDisposed Then Splash.Dispose()
             For Each f In New String() {FichierCam, Path.ChangeExtension(FichierCam, ".dat")}
                 If File.Exists(f) Then File.Delete(f)
