@@ -132,8 +132,12 @@ Namespace Controles
                 BroseDégradé = New LinearGradientBrush(RectanglePanel, _Couleur1, _Couleur2, _Degrade)
                 pevent.Graphics.FillRectangle(BroseDégradé, RectanglePanel)
                 BroseDégradé.Dispose()
+            ElseIf BackColor.A < 255 Then
+                ' A see-through colour (Transparent) cannot be cleared to: the base method paints
+                ' the parent's background behind the panel.
+                MyBase.OnPaintBackground(pevent)
             Else
-                ' The base method is never called, so BackgroundImage is not drawn.
+                ' The base method is not called here, so BackgroundImage is not drawn.
                 pevent.Graphics.Clear(BackColor)
             End If
         End Sub
