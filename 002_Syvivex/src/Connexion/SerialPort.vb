@@ -508,8 +508,8 @@ Public Class SerialPort
     Protected Overrides Sub Dispose(disposing As Boolean)
 
         ' The private stream of the base SerialPort is read by reflection and disposed before the
-        ' base Dispose. Any error from that Dispose is ignored.
-        Dim stream = GetType(IO.Ports.SerialPort).GetField("internalSerialStream", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Me)
+        ' base Dispose. Any error from that Dispose is ignored. Mono has no such field: nothing to do.
+        Dim stream = GetType(IO.Ports.SerialPort).GetField("internalSerialStream", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(Me)
         If stream IsNot Nothing Then
             Try
                 DirectCast(stream, IO.Stream).Dispose()
