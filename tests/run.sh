@@ -13,8 +13,11 @@ if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:91
   sleep 1
 fi
+# Paire de pty du bouton poussoir (tests/BoutonPoussoirTests.vb) ; ptymodem.so laisse Mono ouvrir un pty.
+socat pty,raw,echo=0,link=/tmp/bouton-test-tty pty,raw,echo=0,link=/tmp/bouton-test-dev & PIDS+=($!)
+sleep 0.5
 set -o pipefail
-mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+LD_PRELOAD="$ROOT/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none "$@" | tee /tmp/xunit-summary.txt
 # The plain closing line: passed = total - errors - failed - skipped.
 sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/xunit-summary.txt |

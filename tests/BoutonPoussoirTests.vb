@@ -1,0 +1,153 @@
+Imports System.IO
+Imports System.Threading
+Imports CameraRecorder
+
+''' <summary>
+''' Bouton poussoir sur port série (issue 8). La paire de pty est faite par tests/run.sh (socat) :
+''' le programme lit /tmp/bouton-test-tty, le test écrit l'état du bouton sur /tmp/bouton-test-dev
+''' ("1" appuyé, "0" relâché), comme le stand-in stubs/BoutonPoussoirStub.
+''' </summary>
+Public Class BoutonPoussoirTests
+
+    Friend Const PORT As String = "/tmp/bouton-test-tty"
+    Private Const APPAREIL As String = "/tmp/bouton-test-dev"
+
+    Friend Shared Sub Bouton(ByVal Etat As String)
+        Using Fs As New FileStream(APPAREIL, FileMode.Open, FileAccess.Write)
+            Fs.WriteByte(CByte(AscW(Etat)))
+        End Using
+    End Sub
+
+    ''' <summary>Fait tourner la boucle de messages jusqu'à la condition ou au délai.</summary>
+    Friend Shared Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal DelaiMs As Integer = 5000) As Boolean
+        Dim Fin As Date = Date.Now.AddMilliseconds(DelaiMs)
+        While Not Condition() AndAlso Date.Now < Fin
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+        Return Condition()
+    End Function
+
+    ''' <summary>
+    ''' Ferme chaque boîte de message dès qu'elle paraît (aucun test n'attend sur une fenêtre
+    ''' modale) et garde leurs titres ; Action, si donnée, agit sur les autres fenêtres ouvertes.
+    ''' </summary>
+    Friend Class Fenetres
+        Implements IDisposable
+        Public ReadOnly Titres As New List(Of String)
+        Private ReadOnly _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
+        Public Action As Action(Of Form)
+
+        Public Sub New()
+            AddHandler _Timer.Tick, Sub()
+                                        For Each F As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                            If F.GetType().Name.Contains("MessageBox") Then
+                                                Titres.Add(F.Text)
+                                                F.Close()
+                                            ElseIf Action IsNot Nothing Then
+                                                Action(F)
+                                            End If
+                                        Next
+                                    End Sub
+            _Timer.Start()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Timer.Stop()
+            _Timer.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>FormMain par défaut (celle que lisent les dialogues), affichée.</summary>
+    Friend Shared Function Principale() As FormMain
+        Dim F As FormMain = CameraRecorder.My.MyProject.Forms.FormMain
+        F.Show()
+        Application.DoEvents()
+        Return F
+    End Function
+
+    <Fact>
+    Public Sub DialogueTestOkEtOuvertureParFormMain()
+        Dim Main As FormMain = Principale()
+        Main.Parametres.ActiverBoutonPoussoir = False
+        Dim Etape As Integer = 0
+
+        ' Menu Outils > Bouton poussoir : activer, choisir le pty, Tester (appui), OK.
+        Using Boites As New Fenetres
+            Boites.Action = Sub(F)
+                                Dim D = TryCast(F, FormBoutonPoussoir)
+                                If D Is Nothing OrElse Not D.Visible OrElse Not D.Enabled Then Return
+                                If Etape = 0 Then
+                                    Etape = 1
+                                    D.chkActiver.Checked = True
+                                    ' Mono ne liste que /dev/ttyS*, ttyUSB*, ttyACM* : le pty est ajouté à la liste.
+                                    D.btRafraichirPortSerie.PerformClick()
+                                    If Not D.cbPortSerie.Items.Contains(PORT) Then D.cbPortSerie.Items.Add(PORT)
+                                    D.cbPortSerie.SelectedItem = PORT
+                                    D.btTester.PerformClick()
+                                    Assert.False(D.Enabled)
+                                    Bouton("1")
+                                    Bouton("0")
+                                ElseIf Etape = 1 AndAlso Boites.Titres.Count > 0 Then
+                                    Etape = 2
+                                    D.btOK.PerformClick()
+                                End If
+                            End Sub
+            Main.tsmiConnexionBoutonPoussoir.PerformClick()
+            Assert.Equal({CameraRecorder.My.Resources.lang.Information}, Boites.Titres.ToArray())
+        End Using
+
+        Try
+            Assert.True(Main.Parametres.ActiverBoutonPoussoir)
+            Assert.Equal(PORT, Main.Parametres.PortSerieBoutonPoussoir)
+            Assert.True(Main.BoutonPoussoir.EstConnecte)
+            Assert.True(Main.tsslBoutonPoussoirValeur.Visible)
+            Assert.Equal(PORT & " (" & CameraRecorder.My.Resources.lang.Connecte & ")", Main.tsslBoutonPoussoirValeur.Text)
+        Finally
+            Main.BoutonPoussoir.FermerConnexion()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AppuiEnregistreEtSignetRelachementArrete()
+        Dim Main As FormMain = Principale()
+        Dim Fichier As String = Path.Combine(Path.GetTempPath(), "bouton-test.cam")
+        Dim Jpeg As Byte()
+        Using Bmp As New Bitmap(32, 24), Ms As New MemoryStream
+            Bmp.Save(Ms, Imaging.ImageFormat.Jpeg)
+            Jpeg = Ms.ToArray()
+        End Using
+
+        ' Derrière la licence : un fichier ouvert avec deux images enregistrées, enregistrement arrêté.
+        Dim Cam As FichierCamera = Main.FichierCamera
+        Cam.Fermer()
+        For Each F As String In Directory.GetFiles(Path.GetTempPath(), "bouton-test.*")
+            File.Delete(F)
+        Next
+        Cam.Ouvrir(Fichier, FileMode.OpenOrCreate)
+        Cam.Enregistrer = True
+        For i As Integer = 1 To 2
+            Dim Img As New Camera.ImageRecue(Jpeg.Length, Date.Now.AddMilliseconds(i * 40))
+            Jpeg.CopyTo(Img.Octets, 0)
+            Cam.EnregistrerImagesRecues({Img})
+        Next
+        Cam.Enregistrer = False
+        Cam.Filtre = FichierCamera.Enregistrement.EnumFlag.Tout
+        Assert.Equal(0, Cam.NombreEnregistrementsFiltres)
+
+        Main.BoutonPoussoir.OuvrirConnexion(PORT, Syvivex.Controles.BoutonPoussoirRS232.EnumMode.Latchet)
+        Try
+            Bouton("1")
+            Assert.True(Attendre(Function() Cam.Enregistrer))
+            Assert.True(Main.tsbEnregistrer.Checked)
+            Assert.Equal(1, Cam.NombreEnregistrementsFiltres)
+            Assert.Equal(CByte(FichierCamera.Enregistrement.EnumFlag.Signet), Cam(0).Flag And CByte(FichierCamera.Enregistrement.EnumFlag.Signet))
+            Bouton("0")
+            Assert.True(Attendre(Function() Not Cam.Enregistrer))
+        Finally
+            Main.BoutonPoussoir.FermerConnexion()
+            Cam.Fermer()
+        End Try
+    End Sub
+
+End Class
