@@ -105,7 +105,34 @@ Public Class BoutonPoussoirTests
             Assert.Equal(PORT & " (" & CameraRecorder.My.Resources.lang.Connecte & ")", Main.tsslBoutonPoussoirValeur.Text)
         Finally
             Main.BoutonPoussoir.FermerConnexion()
+            Main.Parametres.ActiverBoutonPoussoir = False
+            Parametres.Ecrire(Main.Parametres)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub PortImpossibleAOuvrirMessageErreur()
+        Dim Main As FormMain = Principale()
+        Main.Parametres.ActiverBoutonPoussoir = True
+        Main.Parametres.PortSerieBoutonPoussoir = "/tmp/bouton-absent"
+
+        ' OK sans port listé garde le port enregistré ; FormMain l'ouvre et signale l'échec.
+        Using Boites As New Fenetres
+            Boites.Action = Sub(F)
+                                Dim D = TryCast(F, FormBoutonPoussoir)
+                                If D IsNot Nothing AndAlso D.Visible Then
+                                    D.cbPortSerie.Items.Clear()
+                                    D.btOK.PerformClick()
+                                End If
+                            End Sub
+            Main.tsmiConnexionBoutonPoussoir.PerformClick()
+            Assert.True(Attendre(Function() Boites.Titres.Count > 0))
+            Assert.Equal({CameraRecorder.My.Resources.lang.Erreur}, Boites.Titres.ToArray())
+        End Using
+        Main.Parametres.ActiverBoutonPoussoir = False
+        Parametres.Ecrire(Main.Parametres)
+        Assert.False(Main.BoutonPoussoir.EstConnecte)
+        Assert.Equal("/tmp/bouton-absent (" & CameraRecorder.My.Resources.lang.Deconnecte & ")", Main.tsslBoutonPoussoirValeur.Text)
     End Sub
 
     <Fact>

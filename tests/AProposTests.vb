@@ -1,0 +1,125 @@
+Imports System.IO
+Imports CameraRecorder
+Imports Tests.BoutonPoussoirTests
+
+''' <summary>
+''' Cadre du programme (issue 9) : boîte A propos (démarrage et menu Aide), utilitaire du dongle,
+''' vérification de licence, menu des langues, journal des exceptions.
+''' </summary>
+Public Class AProposTests
+
+    <Fact>
+    Public Sub DemarrageFonduPuisFormMainEtLicenceRefusee()
+        Dim Formes = CameraRecorder.My.MyProject.Forms
+        Formes.FormMain = Nothing
+        Formes.FormAPropos = Nothing
+
+        Using Boites As New Fenetres
+            ' Démarrage : la boîte par défaut, sans FormMain, est l'écran de démarrage.
+            Dim Splash As FormAPropos = Formes.FormAPropos
+            Splash.Show()
+            Assert.True(Splash.Opacity < 1.0)
+            Assert.False(Splash.btOK.Visible)
+            Assert.True(Attendre(Function() Formes.m_FormMain IsNot Nothing AndAlso Formes.m_FormMain.Visible, 8000))
+            Assert.True(Attendre(Function() Splash.IsDisposed OrElse Not Splash.Visible, 5000))
+            Application.DoEvents()
+
+            ' Sa fermeture vérifie la licence : pas de dongle, mode démonstration.
+            Dim Main As FormMain = Formes.FormMain
+            Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, Main.tslLicence.Text)
+            Assert.False(Main.tsbEnregistrer.Enabled)
+            Assert.False(Main.FichierCamera.Enregistrer)
+            Assert.NotEqual(0, ModuleDris.Dris.ret_code)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MenuAideAProposEtDongleUneSeuleCopie()
+        Dim Main As FormMain = Principale()
+        Dim Titre As String = Nothing
+        ' xunit copie les assemblages ailleurs : l'utilitaire construit à côté du programme y est copié.
+        Dim Tests As String = Path.GetDirectoryName(New Uri(GetType(AProposTests).Assembly.CodeBase).LocalPath)
+        Dim Utilitaire As String = Path.Combine(CameraRecorder.My.MyProject.Application.Info.DirectoryPath, "DinkeyChange.exe")
+        If Not File.Exists(Utilitaire) Then File.Copy(Path.Combine(Tests, "../../../../001_CameraRecorder/src/bin/Debug/net48/DinkeyChange.exe"), Utilitaire)
+        Dim Copies As Integer = -1
+
+        Using Boites As New Fenetres
+            Boites.Action = Sub(F)
+                                Dim A = TryCast(F, FormAPropos)
+                                If A Is Nothing OrElse Not A.Visible OrElse Titre IsNot Nothing Then Return
+                                Titre = A.lblTitreLogiciel.Text
+                                Assert.True(A.btOK.Visible)
+                                Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, A.lblLicence.Text)
+                                A.btInformationDongle.PerformClick()
+                                A.btInformationDongle.PerformClick()
+                                Attendre(Function() Dinkey().Length > 0)
+                                Threading.Thread.Sleep(500)
+                                Copies = Dinkey().Length
+                                A.btOK.PerformClick()
+                            End Sub
+            Main.tsmiAPropos.PerformClick()
+        End Using
+        For Each Id As Integer In Dinkey()
+            Process.GetProcessById(Id).Kill()
+        Next
+
+        Assert.Equal(1, Copies)
+        Assert.Contains("(v1.0.0)", Titre)
+        Assert.Contains("Copyright", Titre)
+    End Sub
+
+    ''' <summary>Processus dont la ligne de commande nomme DinkeyChange.exe.</summary>
+    Private Shared Function Dinkey() As Integer()
+        Dim Ids As New List(Of Integer)
+        For Each Dossier As String In Directory.GetDirectories("/proc")
+            Dim Id As Integer
+            If Integer.TryParse(Path.GetFileName(Dossier), Id) Then
+                Try
+                    If File.ReadAllText(Path.Combine(Dossier, "cmdline")).Contains("DinkeyChange.exe") Then Ids.Add(Id)
+                Catch
+                End Try
+            End If
+        Next
+        Return Ids.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub LangueChoisieAppliqueeEtEnregistree()
+        Dim Main As FormMain = Principale()
+        Dim Items = Main.tsmiLangue.DropDownItems.Cast(Of ToolStripItem)()
+
+        ' Aucun satellite livré : seul l'anglais, sous son nom natif.
+        Assert.Equal({"en"}, Items.Select(Function(i) CStr(i.Tag)).ToArray())
+        Assert.Equal("English", Items(0).Text)
+
+        Main.Parametres.Langue = "fr"
+        Main.tsmiLangue.Text = ""
+        Items(0).PerformClick()
+
+        Assert.Equal(CameraRecorder.My.Resources.lang.Langue, Main.tsmiLangue.Text)
+        Assert.Equal("en", Parametres.Lire().Langue)
+    End Sub
+
+    <Fact>
+    Public Sub ExceptionEcriteDansTraceEtBoiteErreur()
+        Dim Main As FormMain = Principale()
+        Dim Marque As String = "bouton-trace-" & Guid.NewGuid().ToString("N")
+
+        Using Boites As New Fenetres
+            Try
+                Throw New InvalidOperationException(Marque)
+            Catch ex As Exception
+                Main.EcrireException(ex, False)
+                Assert.Empty(Boites.Titres)
+                Main.EcrireException(ex, True)
+            End Try
+            Assert.Contains(CameraRecorder.My.Resources.lang.Erreur, Boites.Titres)
+        End Using
+
+        Dim Trace As String = Path.Combine(Syvivex.Fonctions.Fichier.ObtenirRepertoireData(), "Trace.txt")
+        Using Lecteur As New StreamReader(New FileStream(Trace, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Assert.Contains(Marque, Lecteur.ReadToEnd())
+        End Using
+    End Sub
+
+End Class
