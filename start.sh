@@ -11,4 +11,12 @@ mkdir -p "$DATA"
 [ -f "$DATA/Settings.xml" ] || cp 001_CameraRecorder/Settings.xml "$DATA/Settings.xml"
 PIDS=()
 trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; done' EXIT
-mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe
+# Bouton poussoir : paire de pty (le programme lit /tmp/bouton-tty, nommé dans Settings.xml) et
+# son stand-in, qui lit ses commandes dans /tmp/bouton-cmd (echo p|r|"t 500" > /tmp/bouton-cmd).
+socat pty,raw,echo=0,link=/tmp/bouton-tty pty,raw,echo=0,link=/tmp/bouton-dev & PIDS+=($!)
+sleep 0.5
+rm -f /tmp/bouton-cmd && mkfifo /tmp/bouton-cmd
+mono stubs/BoutonPoussoirStub/bin/Debug/net48/BoutonPoussoirStub.exe /tmp/bouton-dev <>/tmp/bouton-cmd & PIDS+=($!)
+# ptymodem.so : Mono 6.8 n'ouvre pas un pty sans lui (lignes modem absentes).
+LD_PRELOAD="$PWD/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" \
+  mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe
