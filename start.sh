@@ -17,4 +17,12 @@ mono stubs/ChronometreStub/bin/Debug/net48/ChronometreStub.exe -p 2 -u 2009 -a 2
 # Stand-in for the IP camera (HTTP 127.0.0.1:80, RTSP 127.0.0.1:554), user and password of the
 # program's default settings (Parametres.vb).
 mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER & PIDS+=($!)
-mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe
+# Bouton poussoir : paire de pty (le programme lit /tmp/bouton-tty, nommé dans Settings.xml) et
+# son stand-in, qui lit ses commandes dans /tmp/bouton-cmd (echo p|r|"t 500" > /tmp/bouton-cmd).
+socat pty,raw,echo=0,link=/tmp/bouton-tty pty,raw,echo=0,link=/tmp/bouton-dev & PIDS+=($!)
+sleep 0.5
+rm -f /tmp/bouton-cmd && mkfifo /tmp/bouton-cmd
+mono stubs/BoutonPoussoirStub/bin/Debug/net48/BoutonPoussoirStub.exe /tmp/bouton-dev <>/tmp/bouton-cmd & PIDS+=($!)
+# ptymodem.so : Mono 6.8 n'ouvre pas un pty sans lui (lignes modem absentes).
+LD_PRELOAD="$PWD/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" \
+  mono 001_CameraRecorder/src/bin/Debug/net48/CameraRecorder.exe

@@ -21,10 +21,12 @@ mono "$STUB" -p 5 -u 2024 -a 2025 -t 2026 -m 2027 </dev/null >/tmp/chrono-stub-5
 # Stand-in for the IP camera (HTTP 127.0.0.1:80, RTSP 127.0.0.1:554), user and password of the
 # program's default settings.
 mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER >/tmp/CameraStub-tests.log 2>&1 & PIDS+=($!)
+# Paire de pty du bouton poussoir (tests/BoutonPoussoirTests.vb) ; ptymodem.so laisse Mono ouvrir un pty.
+socat pty,raw,echo=0,link=/tmp/bouton-test-tty pty,raw,echo=0,link=/tmp/bouton-test-dev & PIDS+=($!)
 sleep 1
 set -o pipefail
 SUMMARY=$(mktemp)
-mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+LD_PRELOAD="$ROOT/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none "$@" | tee "$SUMMARY"
 # The plain closing line: passed = total - errors - failed - skipped.
 sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$SUMMARY" |
