@@ -9,31 +9,6 @@ Imports Tests.BoutonPoussoirTests
 Public Class AProposTests
 
     <Fact>
-    Public Sub DemarrageFonduPuisFormMainEtLicenceRefusee()
-        Dim Formes = CameraRecorder.My.MyProject.Forms
-        Formes.FormMain = Nothing
-        Formes.FormAPropos = Nothing
-
-        Using Boites As New Fenetres
-            ' Démarrage : la boîte par défaut, sans FormMain, est l'écran de démarrage.
-            Dim Splash As FormAPropos = Formes.FormAPropos
-            Splash.Show()
-            Assert.True(Splash.Opacity < 1.0)
-            Assert.False(Splash.btOK.Visible)
-            Assert.True(Attendre(Function() Formes.m_FormMain IsNot Nothing AndAlso Formes.m_FormMain.Visible, 8000))
-            Assert.True(Attendre(Function() Splash.IsDisposed OrElse Not Splash.Visible, 5000))
-            Application.DoEvents()
-
-            ' Sa fermeture vérifie la licence : pas de dongle, mode démonstration.
-            Dim Main As FormMain = Formes.FormMain
-            Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, Main.tslLicence.Text)
-            Assert.False(Main.tsbEnregistrer.Enabled)
-            Assert.False(Main.FichierCamera.Enregistrer)
-            Assert.NotEqual(0, ModuleDris.Dris.ret_code)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub MenuAideAProposEtDongleUneSeuleCopie()
         Dim Main As FormMain = Principale()
         Dim Titre As String = Nothing

@@ -18,46 +18,6 @@ Public Class BoutonPoussoirTests
         End Using
     End Sub
 
-    ''' <summary>Fait tourner la boucle de messages jusqu'à la condition ou au délai.</summary>
-    Friend Shared Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal DelaiMs As Integer = 5000) As Boolean
-        Dim Fin As Date = Date.Now.AddMilliseconds(DelaiMs)
-        While Not Condition() AndAlso Date.Now < Fin
-            Application.DoEvents()
-            Thread.Sleep(20)
-        End While
-        Return Condition()
-    End Function
-
-    ''' <summary>
-    ''' Ferme chaque boîte de message dès qu'elle paraît (aucun test n'attend sur une fenêtre
-    ''' modale) et garde leurs titres ; Action, si donnée, agit sur les autres fenêtres ouvertes.
-    ''' </summary>
-    Friend Class Fenetres
-        Implements IDisposable
-        Public ReadOnly Titres As New List(Of String)
-        Private ReadOnly _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
-        Public Action As Action(Of Form)
-
-        Public Sub New()
-            AddHandler _Timer.Tick, Sub()
-                                        For Each F As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                            If F.GetType().Name.Contains("MessageBox") Then
-                                                Titres.Add(F.Text)
-                                                F.Close()
-                                            ElseIf Action IsNot Nothing Then
-                                                Action(F)
-                                            End If
-                                        Next
-                                    End Sub
-            _Timer.Start()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Timer.Stop()
-            _Timer.Dispose()
-        End Sub
-    End Class
-
     ''' <summary>FormMain par défaut (celle que lisent les dialogues), affichée.</summary>
     Friend Shared Function Principale() As FormMain
         Dim F As FormMain = CameraRecorder.My.MyProject.Forms.FormMain

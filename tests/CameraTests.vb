@@ -14,41 +14,6 @@ Public Class CameraTests
     Private Const MOT_PASSE As String = "PASSWORD_PLACEHOLDER"
 
     ''' <summary>
-    ''' Ferme chaque boîte de message dès qu'elle s'ouvre et garde son titre et son texte.
-    ''' </summary>
-    Private Class BoitesMessage
-        Implements IDisposable
-        Public ReadOnly Textes As New List(Of String)
-        Private WithEvents _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
-
-        Public Sub New()
-            _Timer.Start()
-        End Sub
-
-        Private Sub _Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Timer.Tick
-            For Each Form As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                If Form.GetType().Name.Contains("MessageBox") Then
-                    Textes.Add(Form.Text & " : " & String.Join(" ", Form.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) CStr(c.GetValue(Form)))))
-                    Form.Close()
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Timer.Dispose()
-        End Sub
-    End Class
-
-    Private Shared Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal DelaiMs As Integer = 10000) As Boolean
-        Dim Chrono As Stopwatch = Stopwatch.StartNew()
-        While Not Condition() AndAlso Chrono.ElapsedMilliseconds < DelaiMs
-            Application.DoEvents()
-            Thread.Sleep(20)
-        End While
-        Return Condition()
-    End Function
-
-    ''' <summary>
     ''' La fenêtre principale (instance par défaut, celle que les dialogues utilisent), ses
     ''' paramètres pointés sur le stand-in et un fichier caméra temporaire.
     ''' </summary>
@@ -82,7 +47,7 @@ Public Class CameraTests
         Dim Etats As New List(Of String)
         Dim Pilote As New System.Windows.Forms.Timer With {.Interval = 100}
         Try
-            Using Boites As New BoitesMessage
+            Using Boites As New Fenetres
                 AddHandler Main.tsslCameraValeur.TextChanged, Sub() Etats.Add(Main.tsslCameraValeur.Text)
                 ' Le dialogue est modal : dès que le bouton Résolution a rempli la liste depuis la
                 ' caméra, on choisit 320x240 et on valide.
@@ -136,7 +101,7 @@ Public Class CameraTests
     Public Sub VideoMauvaisMotPasseMessageCodeHttp()
         Dim Main As FormMain = OuvrirFormMain()
         Try
-            Using Boites As New BoitesMessage
+            Using Boites As New Fenetres
                 Main.Camera.Connexion("127.0.0.1", "root", "mauvais")
                 Main.Camera.LireVideoMjpg(5, 30)
 
@@ -154,7 +119,7 @@ Public Class CameraTests
     Public Sub ControleCameraChaqueCommandeAttendLaReponse()
         Dim Main As FormMain = OuvrirFormMain()
         Try
-            Using Boites As New BoitesMessage
+            Using Boites As New Fenetres
                 Main.Camera.Connexion("127.0.0.1", "root", MOT_PASSE)
                 Main.tsmiControleCamera.PerformClick()
                 Dim Controle As FormCameraControle = CameraRecorder.My.MyProject.Forms.m_FormCameraControle

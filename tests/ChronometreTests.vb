@@ -21,19 +21,6 @@ Public Class ChronometreTests
 #Region "Outils"
 
     ''' <summary>
-    ''' Attend une condition en laissant tourner la boucle des messages.
-    ''' </summary>
-    Friend Shared Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal Ms As Integer = 3000) As Boolean
-        Dim Fin As DateTime = DateTime.Now.AddMilliseconds(Ms)
-        While Not Condition()
-            If DateTime.Now > Fin Then Return False
-            Application.DoEvents()
-            Thread.Sleep(20)
-        End While
-        Return True
-    End Function
-
-    ''' <summary>
     ''' Appareil UDP : Systeme ouvert sur PORT_LOCAL, l'appareil sur PORT_APPAREIL ; Recus garde ce
     ''' que le programme envoie, Passages ce qu'il lève.
     ''' </summary>

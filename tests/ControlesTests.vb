@@ -22,14 +22,6 @@ Friend Module Fenetre
         Return f
     End Function
 
-    Friend Sub Attendre(Optional ByVal Ms As Integer = 300)
-        Dim Fin As Date = Date.Now.AddMilliseconds(Ms)
-        Do
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop While Date.Now < Fin
-    End Sub
-
     ''' <summary>Appelle la méthode protégée On* du contrôle (la redéfinition est appelée).</summary>
     Friend Sub Appeler(ByVal c As Control, ByVal Methode As String, ByVal e As EventArgs)
         Dim m As MethodInfo = GetType(Control).GetMethod(Methode, BindingFlags.Instance Or BindingFlags.NonPublic)

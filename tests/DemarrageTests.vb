@@ -4,27 +4,6 @@ Imports Syvivex.Fonctions
 
 Public Class DemarrageTests
 
-    ''' <summary>
-    ''' Fait tourner les messages jusqu'à ce que la condition soit vraie (ou le délai passé). Les
-    ''' boîtes de message qui s'ouvrent entre-temps sont fermées (réponse par défaut).
-    ''' </summary>
-    Friend Shared Function Attendre(ByVal Condition As Func(Of Boolean), ByVal DelaiMs As Integer) As Boolean
-        Dim Fin As DateTime = DateTime.Now.AddMilliseconds(DelaiMs)
-        Using Minuterie As New Timer With {.Interval = 100}
-            AddHandler Minuterie.Tick, Sub(s, e)
-                                           For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                               If f.GetType().Name.Contains("MessageBox") Then f.Close()
-                                           Next
-                                       End Sub
-            Minuterie.Start()
-            While Not Condition() AndAlso DateTime.Now < Fin
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
-        End Using
-        Return Condition()
-    End Function
-
     <Fact>
     Public Sub DemarrageParLEcranAProposPuisFenetrePrincipale()
         Dim Donnees As String = Fichier.ObtenirRepertoireData()
@@ -36,9 +15,13 @@ Public Class DemarrageTests
         CameraRecorder.My.MyProject.Forms.FormMain = Nothing
         CameraRecorder.My.MyProject.Forms.FormAPropos = Nothing
         Dim Splash As CameraRecorder.FormAPropos = CameraRecorder.My.MyProject.Forms.FormAPropos
+        Dim Boites As New Fenetres
         Splash.Show()
         Try
-            ' Fondu, 3 s d'affichage, puis la fenêtre principale et le fondu de fermeture.
+            ' Ecran de démarrage : fondu d'ouverture, sans bouton OK.
+            Assert.True(Splash.Opacity < 1.0)
+            Assert.False(Splash.btOK.Visible)
+            ' 3 s d'affichage, puis la fenêtre principale et le fondu de fermeture.
             Assert.True(Attendre(Function() Splash.IsDisposed OrElse Not Splash.Visible, 15000))
             Dim Principale As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.m_FormMain
             Assert.NotNull(Principale)
@@ -56,6 +39,7 @@ Public Class DemarrageTests
             GetType(CameraRecorder.FormMain).GetMethod("FormMain_FormClosing", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Principale, New Object() {Principale, New FormClosingEventArgs(CloseReason.ApplicationExitCall, False)})
             Assert.Contains("<ImagesSeconde>7</ImagesSeconde>", File.ReadAllText(FichierParametres))
         Finally
+            Boites.Dispose()
             CameraRecorder.My.MyProject.Forms.FormMain = Nothing
             If Not Splash.IsDisposed Then Splash.Dispose()
             For Each f In New String() {FichierCam, Path.ChangeExtension(FichierCam, ".dat")}

@@ -104,14 +104,6 @@ Public Class FichierCameraTests : Implements IDisposable
         Minuteur.Start()
     End Sub
 
-    Private Shared Sub Attendre(ByVal Millisecondes As Integer)
-        Dim Fin As Date = Date.Now.AddMilliseconds(Millisecondes)
-        While Date.Now < Fin
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        End While
-    End Sub
-
 #End Region
 
 #Region "Tâches"

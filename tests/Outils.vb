@@ -1,0 +1,58 @@
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Outils communs des tests de fenêtres : attendre en laissant tourner la boucle des messages,
+''' fermer les boîtes de message (aucun test n'attend sur une fenêtre modale).
+''' </summary>
+Friend Module Outils
+
+    ''' <summary>Fait tourner la boucle de messages jusqu'à la condition ou au délai.</summary>
+    Friend Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal DelaiMs As Integer = 10000) As Boolean
+        Dim Chrono As Stopwatch = Stopwatch.StartNew()
+        While Not Condition() AndAlso Chrono.ElapsedMilliseconds < DelaiMs
+            Application.DoEvents()
+            Thread.Sleep(20)
+        End While
+        Return Condition()
+    End Function
+
+    ''' <summary>Fait tourner la boucle de messages pendant Ms millisecondes.</summary>
+    Friend Sub Attendre(Optional ByVal Ms As Integer = 300)
+        Attendre(Function() False, Ms)
+    End Sub
+
+    ''' <summary>
+    ''' Ferme chaque boîte de message dès qu'elle paraît et garde son titre (Titres) et son titre
+    ''' suivi de son texte (Textes) ; Action, si donnée, agit sur les autres fenêtres ouvertes.
+    ''' </summary>
+    Friend Class Fenetres
+        Implements IDisposable
+        Public ReadOnly Titres As New List(Of String)
+        Public ReadOnly Textes As New List(Of String)
+        Public Action As Action(Of Form)
+        Private WithEvents _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
+
+        Public Sub New()
+            _Timer.Start()
+        End Sub
+
+        Private Sub _Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _Timer.Tick
+            For Each F As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                If F.GetType().Name.Contains("MessageBox") Then
+                    Titres.Add(F.Text)
+                    Textes.Add(F.Text & " : " & String.Join(" ", F.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) CStr(c.GetValue(F)))))
+                    F.Close()
+                ElseIf Action IsNot Nothing Then
+                    Action(F)
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Timer.Stop()
+            _Timer.Dispose()
+        End Sub
+    End Class
+
+End Module
