@@ -379,26 +379,13 @@ Public Class SerialPort
                     'Log informations
                     LogInfo(Diagnostics.TraceLevel.Verbose, "Envoi données (" & Taille & " Octets)")
 
-                    ' The array is read after this call returns, so the caller must not change it
-                    ' until the write completes.
-                    MyBase.BaseStream.BeginWrite(Octets, Index, Taille, AddressOf BeginWriteCallBack, Nothing)
+                    ' Written at once: under Mono the stream's BeginWrite waits for the pending
+                    ' BeginRead to end, that is for the next byte received.
+                    MyBase.BaseStream.Write(Octets, Index, Taille)
 
                 End If
 
             End SyncLock
-        Catch ex As Exception
-            TraceApp.Ecrire(Diagnostics.TraceLevel.Info, ex)
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Callback de l'envoi asynchrone
-    ''' </summary>
-    ''' <param name="ar"></param>
-    Private Sub BeginWriteCallBack(ar As IAsyncResult)
-        Try
-
-            MyBase.BaseStream.EndWrite(ar)
         Catch ex As Exception
             TraceApp.Ecrire(Diagnostics.TraceLevel.Info, ex)
             ' A failed write closes the connection, as a failed read does.

@@ -139,7 +139,7 @@ Namespace Fonctions
                     ' The hours field cannot show a span of a day or more, so it becomes the whole
                     ' total hours instead: 1.02:03:04.5 gives "26:03:04.500".
                     If Temps.Days = 0 Then
-                        If Temps.Hours > 9 OrElse Format = "hh:mm:ss.fff" Then
+                        If Temps.Hours > 9 OrElse Format <> "[h]h:mm:ss.fff" Then
                             Return Temps.ToString("hh\:mm\:ss\.fff")
                         Else
                             Return Temps.ToString("h\:mm\:ss\.fff")

@@ -719,6 +719,8 @@ Public Class FTP
             ReponseServeur = ex.Message
         End Try
 
+        _ConnexionEnCours = False
+
         ' On envoi le code de retour
         RaiseEvent ResultatCommande(CurrentStatus, ReponseServeur)
     End Sub

@@ -350,7 +350,7 @@ Public Class GPS
         Dim Lat3rad As Double = (Lat1rad + Lat2rad) / 2
         Dim Lon3rad As Double
         Dim TrigQ As Double = Math.Tan(Math.PI / 4 + (Lat1rad / 2))
-        Dim TrigL1 As Double = Math.Tan(Math.PI / 4 + (Lon1rad / 2))
+        Dim TrigL1 As Double = Math.Tan(Math.PI / 4 + (Lat2rad / 2))
         Dim TrigL2 As Double = Math.Tan(Math.PI / 4 + (Lat3rad / 2))
         Lon3rad = (DeltaLonrad * Math.Log(TrigL2) + Lon1rad * Math.Log(TrigL1) - Lon2rad * Math.Log(TrigQ)) / Math.Log(TrigL1 / TrigQ)
 
