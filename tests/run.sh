@@ -23,6 +23,38 @@ mono "$STUB" -p 5 -u 2024 -a 2025 -t 2026 -m 2027 </dev/null >/tmp/chrono-stub-5
 mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER >/tmp/CameraStub-tests.log 2>&1 & PIDS+=($!)
 # Paire de pty du bouton poussoir (tests/BoutonPoussoirTests.vb) ; ptymodem.so laisse Mono ouvrir un pty.
 socat pty,raw,echo=0,link=/tmp/bouton-test-tty pty,raw,echo=0,link=/tmp/bouton-test-dev & PIDS+=($!)
+# Serveur FTP des tests FTP (vsftpd, 127.0.0.1:2121, compte local ftptest/ftptest, racine
+# /tmp/lib-ftp, passif 30000-30050).
+if command -v vsftpd >/dev/null 2>&1 || [ -x /usr/sbin/vsftpd ]; then
+  id ftptest >/dev/null 2>&1 || useradd -M -d /tmp/lib-ftp -s /bin/sh ftptest
+  echo ftptest:ftptest | chpasswd
+  rm -rf /tmp/lib-ftp && mkdir -p /tmp/lib-ftp && chown ftptest /tmp/lib-ftp
+  mkdir -p /var/run/vsftpd/empty
+  cat > /tmp/lib-vsftpd.conf <<'CONF'
+listen=YES
+listen_address=127.0.0.1
+listen_port=2121
+background=NO
+anonymous_enable=NO
+local_enable=YES
+write_enable=YES
+local_umask=022
+local_root=/tmp/lib-ftp
+chroot_local_user=YES
+allow_writeable_chroot=YES
+pasv_enable=YES
+pasv_min_port=30000
+pasv_max_port=30050
+pasv_address=127.0.0.1
+connect_from_port_20=NO
+port_enable=YES
+seccomp_sandbox=NO
+pam_service_name=vsftpd
+secure_chroot_dir=/var/run/vsftpd/empty
+xferlog_enable=NO
+CONF
+  /usr/sbin/vsftpd /tmp/lib-vsftpd.conf & PIDS+=($!)
+fi
 sleep 1
 set -o pipefail
 SUMMARY=$(mktemp)
