@@ -1,6 +1,5 @@
 Imports System.IO
 Imports CameraRecorder
-Imports Tests.BoutonPoussoirTests
 
 ''' <summary>
 ''' Cadre du programme (issue 9) : boîte A propos (démarrage et menu Aide), utilitaire du dongle,
@@ -18,22 +17,18 @@ Public Class AProposTests
         If Not File.Exists(Utilitaire) Then File.Copy(Path.Combine(Tests, "../../../../001_CameraRecorder/src/bin/Debug/net48/DinkeyChange.exe"), Utilitaire)
         Dim Copies As Integer = -1
 
-        Using Boites As New Fenetres
-            Boites.Action = Sub(F)
-                                Dim A = TryCast(F, FormAPropos)
-                                If A Is Nothing OrElse Not A.Visible OrElse Titre IsNot Nothing Then Return
-                                Titre = A.lblTitreLogiciel.Text
-                                Assert.True(A.btOK.Visible)
-                                Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, A.lblLicence.Text)
-                                A.btInformationDongle.PerformClick()
-                                A.btInformationDongle.PerformClick()
-                                Attendre(Function() Dinkey().Length > 0)
-                                Threading.Thread.Sleep(500)
-                                Copies = Dinkey().Length
-                                A.btOK.PerformClick()
-                            End Sub
-            Main.tsmiAPropos.PerformClick()
-        End Using
+        Repondre(Main.tsmiAPropos, Sub(F)
+                                       Dim A = DirectCast(F, FormAPropos)
+                                       Titre = A.lblTitreLogiciel.Text
+                                       Assert.True(A.btOK.Visible)
+                                       Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, A.lblLicence.Text)
+                                       A.btInformationDongle.PerformClick()
+                                       A.btInformationDongle.PerformClick()
+                                       Attendre(Function() Dinkey().Length > 0)
+                                       Threading.Thread.Sleep(500)
+                                       Copies = Dinkey().Length
+                                       A.btOK.PerformClick()
+                                   End Sub)
         For Each Id As Integer In Dinkey()
             Process.GetProcessById(Id).Kill()
         Next

@@ -18,14 +18,6 @@ Public Class BoutonPoussoirTests
         End Using
     End Sub
 
-    ''' <summary>FormMain par défaut (celle que lisent les dialogues), affichée.</summary>
-    Friend Shared Function Principale() As FormMain
-        Dim F As FormMain = CameraRecorder.My.MyProject.Forms.FormMain
-        F.Show()
-        Application.DoEvents()
-        Return F
-    End Function
-
     <Fact>
     Public Sub DialogueTestOkEtOuvertureParFormMain()
         Dim Main As FormMain = Principale()
@@ -77,18 +69,13 @@ Public Class BoutonPoussoirTests
         Main.Parametres.PortSerieBoutonPoussoir = "/tmp/bouton-absent"
 
         ' OK sans port listé garde le port enregistré ; FormMain l'ouvre et signale l'échec.
-        Using Boites As New Fenetres
-            Boites.Action = Sub(F)
-                                Dim D = TryCast(F, FormBoutonPoussoir)
-                                If D IsNot Nothing AndAlso D.Visible Then
-                                    D.cbPortSerie.Items.Clear()
-                                    D.btOK.PerformClick()
-                                End If
-                            End Sub
-            Main.tsmiConnexionBoutonPoussoir.PerformClick()
-            Assert.True(Attendre(Function() Boites.Titres.Count > 0))
-            Assert.Equal({CameraRecorder.My.Resources.lang.Erreur}, Boites.Titres.ToArray())
-        End Using
+        Dim Boites As Fenetres = Repondre(Main.tsmiConnexionBoutonPoussoir, Sub(F)
+                                                                            Dim D = DirectCast(F, FormBoutonPoussoir)
+                                                                            D.cbPortSerie.Items.Clear()
+                                                                            D.btOK.PerformClick()
+                                                                        End Sub)
+        Assert.True(Attendre(Function() Boites.Titres.Count > 0))
+        Assert.Equal({CameraRecorder.My.Resources.lang.Erreur}, Boites.Titres.ToArray())
         Main.Parametres.ActiverBoutonPoussoir = False
         Parametres.Ecrire(Main.Parametres)
         Assert.False(Main.BoutonPoussoir.EstConnecte)

@@ -18,17 +18,13 @@ Public Class CameraTests
     ''' paramètres pointés sur le stand-in et un fichier caméra temporaire.
     ''' </summary>
     Private Shared Function OuvrirFormMain() As FormMain
-        Dim Main As FormMain = CameraRecorder.My.MyProject.Forms.FormMain
-        With Main.Parametres
-            .AdresseIp = "127.0.0.1"
-            .Utilisateur = "root"
-            .MotPasse = MOT_PASSE
-            .Resolution = ""
-            .FichierCamera = Path.Combine(Path.GetTempPath(), "CameraTests-" & Guid.NewGuid().ToString("N") & ".cam")
-        End With
-        Main.Show()
-        Application.DoEvents()
-        Return Main
+        Return Principale(Sub(p)
+                              p.AdresseIp = "127.0.0.1"
+                              p.Utilisateur = "root"
+                              p.MotPasse = MOT_PASSE
+                              p.Resolution = ""
+                              p.FichierCamera = Path.Combine(Path.GetTempPath(), "CameraTests-" & Guid.NewGuid().ToString("N") & ".cam")
+                          End Sub)
     End Function
 
     Private Shared Sub FermerFormMain(ByVal Main As FormMain)
@@ -45,20 +41,18 @@ Public Class CameraTests
         Dim Sauvegarde As Byte() = If(File.Exists(FichierParametres), File.ReadAllBytes(FichierParametres), Nothing)
         Dim Main As FormMain = OuvrirFormMain()
         Dim Etats As New List(Of String)
-        Dim Pilote As New System.Windows.Forms.Timer With {.Interval = 100}
         Try
             Using Boites As New Fenetres
                 AddHandler Main.tsslCameraValeur.TextChanged, Sub() Etats.Add(Main.tsslCameraValeur.Text)
                 ' Le dialogue est modal : dès que le bouton Résolution a rempli la liste depuis la
                 ' caméra, on choisit 320x240 et on valide.
-                AddHandler Pilote.Tick, Sub()
-                                            Dim Dialogue As FormCamera = Application.OpenForms.OfType(Of FormCamera).FirstOrDefault()
-                                            If Dialogue IsNot Nothing AndAlso Dialogue.cbResolution.Items.Count = 3 Then
-                                                Dialogue.cbResolution.SelectedItem = "320x240"
-                                                Dialogue.btOK.PerformClick()
-                                            End If
-                                        End Sub
-                Pilote.Start()
+                Boites.Action = Sub(F)
+                                    Dim Dialogue As FormCamera = TryCast(F, FormCamera)
+                                    If Dialogue IsNot Nothing AndAlso Dialogue.cbResolution.Items.Count = 3 Then
+                                        Dialogue.cbResolution.SelectedItem = "320x240"
+                                        Dialogue.btOK.PerformClick()
+                                    End If
+                                End Sub
                 Main.tsmiConnexionCamera.PerformClick()
 
                 Assert.Equal("320x240", Main.Parametres.Resolution)
@@ -69,7 +63,6 @@ Public Class CameraTests
                 Assert.False(Main.Camera.Connecte)
             End Using
         Finally
-            Pilote.Dispose()
             FermerFormMain(Main)
             If Sauvegarde IsNot Nothing Then File.WriteAllBytes(FichierParametres, Sauvegarde)
         End Try

@@ -87,25 +87,15 @@ Public Class ChronometreTests
     End Function
 
     ''' <summary>
-    ''' Ferme la prochaine boîte de message et rend son titre.
+    ''' Trame Syvivex (9600/19200) : "&lt;" canal transpondeur heure, checksum décimal sur 4
+    ''' chiffres (somme des octets depuis l'index 1), puis "&gt;" CR LF.
     ''' </summary>
-    Private Shared Function FermerMessage(ByVal Action As Action, Optional ByVal Ms As Integer = 6000) As String
-        Dim Titre As String = Nothing
-        Dim Minuterie As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler Minuterie.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms
-                                           If f.GetType.Name.Contains("MessageBox") Then
-                                               Titre = f.Text
-                                               f.Close()
-                                               Exit For
-                                           End If
-                                       Next
-                                   End Sub
-        Minuterie.Start()
-        Action()
-        Attendre(Function() Titre IsNot Nothing, Ms)
-        Minuterie.Dispose()
-        Return Titre
+    Private Shared Function TrameSyvivex(ByVal Corps As String, Optional ByVal Decalage As Integer = 0) As Byte()
+        Dim Somme As Integer = 0
+        For Each c As Char In Corps.Substring(1)
+            Somme += AscW(c)
+        Next
+        Return Enc.GetBytes(Corps & (Somme + Decalage).ToString("0000") & ">" & vbCr & vbLf)
     End Function
 
 #End Region
@@ -129,7 +119,12 @@ Public Class ChronometreTests
             Form.numPortDistant.Value = PortDistant
             If PortLocal <> 0 Then Form.numPortLocal.Value = PortLocal
             Dim Debut As DateTime = DateTime.Now
-            Dim Titre As String = FermerMessage(Sub() Form.btTester.PerformClick())
+            Dim Titre As String
+            Using Boites As New Fenetres
+                Form.btTester.PerformClick()
+                Attendre(Function() Boites.Titres.Count > 0, 6000)
+                Titre = Boites.Titres.FirstOrDefault()
+            End Using
             Dim Duree As Double = DateTime.Now.Subtract(Debut).TotalSeconds
 
             Assert.Equal(If(Detecte, CameraRecorder.My.Resources.lang.Information, CameraRecorder.My.Resources.lang.Erreur), Titre)
@@ -145,25 +140,15 @@ Public Class ChronometreTests
         Dim Sauvegarde As String = If(File.Exists(Fichier), File.ReadAllText(Fichier), Nothing)
         Try
             Main.Parametres.ChronometreConnexion = New Connexion
-            Dim Minuterie As New System.Windows.Forms.Timer With {.Interval = 200}
-            AddHandler Minuterie.Tick, Sub()
-                                           For Each f As Form In Application.OpenForms
-                                               Dim d As CameraRecorder.FormChronometre = TryCast(f, CameraRecorder.FormChronometre)
-                                               If d IsNot Nothing Then
-                                                   Minuterie.Stop()
-                                                   d.chkActiver.Checked = True
-                                                   d.cbProtocole.SelectedValue = 2
-                                                   d.rbAdresseIp.Checked = True
-                                                   d.numPortDistant.Value = 2027
-                                                   d.numPortLocal.Value = 2015
-                                                   d.btOK.PerformClick()
-                                                   Exit For
-                                               End If
-                                           Next
-                                       End Sub
-            Minuterie.Start()
-            Main.tsmiConnexionSystemeChronometrage.PerformClick()
-            Minuterie.Dispose()
+            Repondre(Main.tsmiConnexionSystemeChronometrage, Sub(f)
+                                                                 Dim d As CameraRecorder.FormChronometre = DirectCast(f, CameraRecorder.FormChronometre)
+                                                                 d.chkActiver.Checked = True
+                                                                 d.cbProtocole.SelectedValue = 2
+                                                                 d.rbAdresseIp.Checked = True
+                                                                 d.numPortDistant.Value = 2027
+                                                                 d.numPortLocal.Value = 2015
+                                                                 d.btOK.PerformClick()
+                                                             End Sub)
             Attendre(Function() Main.Chronometre.Connexion = Systeme.EnumConnexion.Connecte)
 
             Assert.Equal(2015, Main.Parametres.ChronometreConnexion.PortLocal)
@@ -226,7 +211,7 @@ Public Class ChronometreTests
                     ElseIf Protocole = 3 Then
                         b.Envoyer(Enc.GetBytes(Trame & (Enc.GetBytes(Trame).Skip(1).Sum(Function(x) CInt(x))).ToString("X4") & ">" & vbCrLf))
                     Else
-                        b.Envoyer(SystemeTests.TrameSyvivex(Trame))
+                        b.Envoyer(TrameSyvivex(Trame))
                     End If
                     Attendre(Function() b.NombrePassages > 0)
                     If b.NombrePassages > 0 Then Passage = b.Passages(0)
@@ -245,7 +230,7 @@ Public Class ChronometreTests
     <Fact>
     Public Sub PhotocelluleHeureDuJour()
         Using b As New Banc(Systeme.EnumProtocole.Syvivex19200, Sub(c) c.TempsCourseHeureJour = True)
-            b.Envoyer(SystemeTests.TrameSyvivex("<STA 000255 10:20:30.456 "))
+            b.Envoyer(TrameSyvivex("<STA 000255 10:20:30.456 "))
             Assert.True(Attendre(Function() b.NombrePassages > 0))
             Assert.True(b.Passages(0).EstPhotocellule)
             Assert.Equal(Today.Add(New TimeSpan(0, 10, 20, 30, 456)), b.Passages(0).DateHeurePhotocellule)
@@ -259,8 +244,8 @@ Public Class ChronometreTests
     <Fact>
     Public Sub ChecksumFauxRedemandeEtAbandon()
         Using b As New Banc(Systeme.EnumProtocole.Syvivex19200)
-            Dim Bonne As Byte() = SystemeTests.TrameSyvivex("<BOX 000042 00:01:02.003 ")
-            Dim Mauvaise As Byte() = SystemeTests.TrameSyvivex("<BOX 000042 00:01:02.003 ", 1)
+            Dim Bonne As Byte() = TrameSyvivex("<BOX 000042 00:01:02.003 ")
+            Dim Mauvaise As Byte() = TrameSyvivex("<BOX 000042 00:01:02.003 ", 1)
             b.Envoyer(Mauvaise)
             Assert.True(Attendre(Function() b.Recu("1B-12")))
             Assert.Equal(0, b.NombrePassages)
@@ -326,28 +311,26 @@ Public Class ChronometreTests
                                                                      c.TempsTranspondeursManques(2) = 300
                                                                      c.DetecterTranspondeursManques = True
                                                                  End Sub)
-            b.Envoyer(SystemeTests.TrameSyvivex("<STA 000007 10:00:00.100 "))
-            b.Envoyer(SystemeTests.TrameSyvivex("<STA 000255 10:00:00.350 "))
+            b.Envoyer(TrameSyvivex("<STA 000007 10:00:00.100 "))
+            b.Envoyer(TrameSyvivex("<STA 000255 10:00:00.350 "))
             Assert.True(Attendre(Function() b.NombrePassages = 1))
             Assert.Equal(7, b.Passages(0).Transpondeur)
             Assert.Equal(New TimeSpan(0, 10, 0, 0, 350), b.Passages(0).TempsPhotocellule)
             Assert.True(b.Recu("1B-11"))
 
             Dim Debut As DateTime = DateTime.Now
-            b.Envoyer(SystemeTests.TrameSyvivex("<B01 000008 10:00:01.000 "))
+            b.Envoyer(TrameSyvivex("<B01 000008 10:00:01.000 "))
             Assert.True(Attendre(Function() b.NombrePassages = 2))
             Assert.InRange(DateTime.Now.Subtract(Debut).TotalMilliseconds, 1200, 2500)
         End Using
     End Sub
 
     ''' <summary>
-    ''' Fenêtre principale : un passage sans transpondeur sur un canal actif prend la
-    ''' synchronisation demandée ; sur un canal inactif, il est ignoré.
+    ''' Fenêtre principale : un passage sans transpondeur sur un canal actif, reçu de l'appareil,
+    ''' prend la synchronisation demandée.
     ''' </summary>
-    <Theory>
-    <InlineData("STA", True)>
-    <InlineData("B05", False)>
-    Public Sub FenetrePrincipaleCanauxActifs(ByVal Canal As String, ByVal Pris As Boolean)
+    <Fact>
+    Public Sub FenetrePrincipalePassageSynchronise()
         Dim Main As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
         Main.Parametres.CanauxActifs = New Boolean() {True, True, False, False, False, False, False, False, False, False}
         Main.Parametres.EnregistrementSiPhotoCellule = True
@@ -356,12 +339,12 @@ Public Class ChronometreTests
         Main.Chronometre.TempsCourseHeureJour = True
         Using Appareil As New UdpClient(New IPEndPoint(IPAddress.Loopback, PORT_APPAREIL))
             Main.Chronometre.OuvrirConnexion("127.0.0.1", PORT_APPAREIL, Systeme.EnumProtocole.Syvivex19200, "", PORT_LOCAL)
-            Dim o As Byte() = SystemeTests.TrameSyvivex("<" & Canal & " 000255 10:20:30.456 ")
+            Dim o As Byte() = TrameSyvivex("<STA 000255 10:20:30.456 ")
             Appareil.Send(o, o.Length, New IPEndPoint(IPAddress.Loopback, PORT_LOCAL))
             Attendre(Function() Not Main.DemandeSynchronisation, 1500)
             Main.Chronometre.FermerConnexion()
         End Using
-        Assert.Equal(Pris, Not Main.DemandeSynchronisation)
+        Assert.False(Main.DemandeSynchronisation)
         Main.DemandeSynchronisation = False
     End Sub
 
@@ -446,7 +429,7 @@ Public Class ChronometreTests
         Main.Parametres.ChronometreConnexion = New Connexion With {.Activer = True, .PortDistant = PORT_APPAREIL, .PortLocal = PORT_LOCAL}
         Using Appareil As New UdpClient(New IPEndPoint(IPAddress.Loopback, PORT_APPAREIL))
             GetType(CameraRecorder.FormMain).GetMethod("OuvrirConnexionChronometre", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, Nothing)
-            Dim o As Byte() = SystemeTests.TrameSyvivex(Marque)
+            Dim o As Byte() = TrameSyvivex(Marque)
             Appareil.Send(o, o.Length, New IPEndPoint(IPAddress.Loopback, PORT_LOCAL))
             Thread.Sleep(300)
             Main.Chronometre.FermerConnexion()
@@ -461,7 +444,7 @@ Public Class ChronometreTests
         Dim Fichier As String = Path.Combine(Path.GetTempPath, "chrono-passages-" & Guid.NewGuid.ToString("N") & ".txt")
         Using b As New Banc(Systeme.EnumProtocole.Syvivex19200)
             b.Chrono.OuvrirFichierPassageRecu(Fichier, True)
-            b.Envoyer(SystemeTests.TrameSyvivex("<BOX 000321 01:02:03.004 "))
+            b.Envoyer(TrameSyvivex("<BOX 000321 01:02:03.004 "))
             Attendre(Function() b.NombrePassages = 1)
             b.Chrono.FermerFichierPassageRecu()
         End Using

@@ -89,21 +89,6 @@ Public Class FichierCameraTests : Implements IDisposable
         f.Dispose()
     End Sub
 
-    ''' <summary>Répond au prochain MessageBox (modal) depuis un minuteur.</summary>
-    Private Shared Sub RepondreMessageBox(ByVal Reponse As DialogResult)
-        Dim Minuteur As New Timer With {.Interval = 300}
-        AddHandler Minuteur.Tick, Sub()
-                                      For Each Fenetre As Form In Application.OpenForms
-                                          If Fenetre.Modal Then
-                                              Minuteur.Stop()
-                                              Fenetre.DialogResult = Reponse
-                                              Exit For
-                                          End If
-                                      Next
-                                  End Sub
-        Minuteur.Start()
-    End Sub
-
 #End Region
 
 #Region "Tâches"
@@ -148,11 +133,12 @@ Public Class FichierCameraTests : Implements IDisposable
             Assert.Equal(7, f.FichierCamera.NombreImages)
 
             ' Supprimer : Non garde le fichier, Oui le supprime et ouvre le fichier par défaut.
-            RepondreMessageBox(DialogResult.No)
-            f.tsmiSupprimer.PerformClick()
-            Assert.True(File.Exists(Renomme))
-            RepondreMessageBox(DialogResult.Yes)
-            f.tsmiSupprimer.PerformClick()
+            Using Boites As New Fenetres With {.Reponse = DialogResult.No}
+                f.tsmiSupprimer.PerformClick()
+                Assert.True(File.Exists(Renomme))
+                Boites.Reponse = DialogResult.Yes
+                f.tsmiSupprimer.PerformClick()
+            End Using
             ' Seul un fichier par défaut ouvert par ce test est effacé à la fin.
             If f.FichierCamera.EstOuvert Then FichierDefaut = f.Parametres.FichierCamera
             Assert.False(File.Exists(Renomme) OrElse File.Exists(Path.ChangeExtension(Renomme, ".dat")))
@@ -186,8 +172,9 @@ Public Class FichierCameraTests : Implements IDisposable
             ' Direct : la dernière image reçue est affichée.
             Assert.Equal(160, f.pbImage.Image.Width)
 
-            RepondreMessageBox(DialogResult.No)
-            Appeler(f, "Enregistrer", True)
+            Using New Fenetres With {.Reponse = DialogResult.No}
+                Appeler(f, "Enregistrer", True)
+            End Using
             Assert.True(f.FichierCamera.Enregistrer)
             Appeler(f, "Enregistrer", False)
             Assert.False(f.FichierCamera.Enregistrer)

@@ -6,11 +6,10 @@ Public Class OptionsTests
 
     Private Function Dialogue(Of T As Form)(ByVal Menu As ToolStripMenuItem, ByVal Reponse As Action(Of T)) As T
         Dim Ouvert As T = Nothing
-        Repondre(Sub(Fenetre)
-                     Ouvert = DirectCast(Fenetre, T)
-                     Reponse(Ouvert)
-                 End Sub)
-        Menu.PerformClick()
+        Repondre(Menu, Sub(Fenetre)
+                           Ouvert = DirectCast(Fenetre, T)
+                           Reponse(Ouvert)
+                       End Sub)
         Return Ouvert
     End Function
 

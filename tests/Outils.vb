@@ -22,15 +22,43 @@ Friend Module Outils
         Attendre(Function() False, Ms)
     End Sub
 
+    ''' <summary>FormMain par défaut (celle que lisent les dialogues), ses paramètres réglés, affichée.</summary>
+    Friend Function Principale(Optional ByVal Reglages As Action(Of CameraRecorder.Parametres) = Nothing) As CameraRecorder.FormMain
+        Dim F As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
+        If Reglages IsNot Nothing Then Reglages(F.Parametres)
+        F.Show()
+        Application.DoEvents()
+        Return F
+    End Function
+
     ''' <summary>
-    ''' Ferme chaque boîte de message dès qu'elle paraît et garde son titre (Titres) et son titre
-    ''' suivi de son texte (Textes) ; Action, si donnée, agit sur les autres fenêtres ouvertes.
+    ''' Clique Menu et passe une fois à Reponse la première fenêtre modale qu'il ouvre (dialogue) ;
+    ''' les boîtes de message sont fermées et gardées dans les Fenetres rendues.
+    ''' </summary>
+    Friend Function Repondre(ByVal Menu As ToolStripItem, ByVal Reponse As Action(Of Form)) As Fenetres
+        Dim Repondu As Boolean = False
+        Using Boites As New Fenetres
+            Boites.Action = Sub(Fenetre)
+                                If Repondu OrElse Not Fenetre.Modal OrElse Not Fenetre.Visible Then Return
+                                Repondu = True
+                                Reponse(Fenetre)
+                            End Sub
+            Menu.PerformClick()
+            Return Boites
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Ferme chaque boîte de message dès qu'elle paraît (ou lui répond Reponse, si donnée) et garde
+    ''' son titre (Titres) et son titre suivi de son texte (Textes) ; Action, si donnée, agit sur
+    ''' les autres fenêtres ouvertes.
     ''' </summary>
     Friend Class Fenetres
         Implements IDisposable
         Public ReadOnly Titres As New List(Of String)
         Public ReadOnly Textes As New List(Of String)
         Public Action As Action(Of Form)
+        Public Reponse As DialogResult = DialogResult.None
         Private WithEvents _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
 
         Public Sub New()
@@ -42,7 +70,7 @@ Friend Module Outils
                 If F.GetType().Name.Contains("MessageBox") Then
                     Titres.Add(F.Text)
                     Textes.Add(F.Text & " : " & String.Join(" ", F.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) CStr(c.GetValue(F)))))
-                    F.Close()
+                    If Reponse = DialogResult.None Then F.Close() Else F.DialogResult = Reponse
                 ElseIf Action IsNot Nothing Then
                     Action(F)
                 End If

@@ -22,15 +22,14 @@ Public MustInherit Class BancFormMain
     Protected Sub New()
         Directory.CreateDirectory(Dossier)
         If File.Exists(_Reglages) Then _ReglagesSauves = File.ReadAllBytes(_Reglages)
-        F = CameraRecorder.My.MyProject.Forms.FormMain
-        F.Parametres.FichierCamera = Path.Combine(Dossier, "essai.cam")
-        F.Parametres.FiltrerEnregistrement = EnumFlag.Tout
-        F.Parametres.TrierEnregistrement = "DateHeure ASC"
-        F.Parametres.ChronometreConnexion.TempsCourseHeureJour = True
-        F.Parametres.EnregistrementSiPhotoCellule = True
-        F.Parametres.CanauxActifs(1) = True
-        F.Show()
-        Application.DoEvents()
+        F = Principale(Sub(p)
+                           p.FichierCamera = Path.Combine(Dossier, "essai.cam")
+                           p.FiltrerEnregistrement = EnumFlag.Tout
+                           p.TrierEnregistrement = "DateHeure ASC"
+                           p.ChronometreConnexion.TempsCourseHeureJour = True
+                           p.EnregistrementSiPhotoCellule = True
+                           p.CanauxActifs(1) = True
+                       End Sub)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -87,20 +86,12 @@ Public MustInherit Class BancFormMain
     End Sub
 
     ''' <summary>
-    ''' Répond à la prochaine fenêtre modale (boîte de message, dialogue) depuis une minuterie, le
-    ''' temps que l'appel qui l'ouvre attend.
+    ''' Enregistrement sur passage, mémoire tampon de Tampon ms avant et après.
     ''' </summary>
-    Protected Shared Sub Repondre(ByVal Reponse As Action(Of Form))
-        Dim Minuterie As New Timer With {.Interval = 100}
-        AddHandler Minuterie.Tick, Sub()
-                                       Dim Modale As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(Fenetre) Fenetre.Modal AndAlso Fenetre.Visible)
-                                       If Modale IsNot Nothing Then
-                                           Minuterie.Stop()
-                                           Minuterie.Dispose()
-                                           Reponse(Modale)
-                                       End If
-                                   End Sub
-        Minuterie.Start()
+    Protected Sub EnregistrerSurPassage(ByVal Tampon As Integer)
+        F.FichierCamera.EnregistrerSiPassage = True
+        F.FichierCamera.MemoireTamponAvantPassage = Tampon
+        F.FichierCamera.MemoireTamponApresPassage = Tampon
     End Sub
 
     Protected Sub Selectionner(ParamArray Lignes As Integer())
@@ -135,8 +126,7 @@ Public Class SignetTests
 
         Selectionner(0, 1, 2)
         F.FolderBrowserDialog.SelectedPath = Dossier
-        Repondre(Sub(Dialogue) Dialogue.DialogResult = DialogResult.OK)
-        F.tsmiSignetExporter.PerformClick()
+        Repondre(F.tsmiSignetExporter, Sub(Dialogue) Dialogue.DialogResult = DialogResult.OK)
         Dim Nom As String = Path.Combine(Dossier, T0.ToString("yyyy_MM_dd HH_mm_ss_fff") & " - 00_00_00_000 - 1.jpg")
         Assert.Equal(3, Directory.GetFiles(Dossier, "*.jpg").Length)
         Using Exportee As New Bitmap(Nom)
@@ -145,8 +135,9 @@ Public Class SignetTests
         End Using
 
         Selectionner(0, 2)
-        Repondre(Sub(Message) Message.DialogResult = DialogResult.Yes)
-        F.tsbSignetSupprimer.PerformClick()
+        Using New Fenetres With {.Reponse = DialogResult.Yes}
+            F.tsbSignetSupprimer.PerformClick()
+        End Using
         Assert.Equal(1, F.dgvEnregistrementsFiltres.RowCount)
         Assert.Equal(2, F.FichierCamera(0).Index)
     End Sub
@@ -160,8 +151,7 @@ Public Class SignetTests
         F.FichierCamera.ModifierSignet(2, EnumFlag.Signet)
         Selectionner(0, 1)
         F.FolderBrowserDialog.SelectedPath = Dossier
-        Repondre(Sub(Dialogue) Dialogue.DialogResult = DialogResult.OK)
-        F.tsmiSignetExporter.PerformClick()
+        Repondre(F.tsmiSignetExporter, Sub(Dialogue) Dialogue.DialogResult = DialogResult.OK)
         Assert.Equal({"1"}, Directory.GetFiles(Dossier, "*.jpg").Select(Function(Nom) Path.GetFileNameWithoutExtension(Nom).Split(" "c).Last))
     End Sub
 
@@ -169,9 +159,7 @@ Public Class SignetTests
 
     <Fact>
     Public Sub GrilleColonnesFiltreTriSelection()
-        F.FichierCamera.EnregistrerSiPassage = True
-        F.FichierCamera.MemoireTamponAvantPassage = 0
-        F.FichierCamera.MemoireTamponApresPassage = 0
+        EnregistrerSurPassage(0)
         F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(200), 0, EnumFlag.Photocellule)
         F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(500), 42, EnumFlag.Transpondeur)
         F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(800), 0, EnumFlag.Signet)
@@ -214,9 +202,7 @@ Public Class SignetTests
     <Fact>
     Public Sub PassagesDuChronometreDeviennentEnregistrements()
         F.Parametres.EnregistrementSiTranspondeur = True
-        F.FichierCamera.EnregistrerSiPassage = True
-        F.FichierCamera.MemoireTamponAvantPassage = 100
-        F.FichierCamera.MemoireTamponApresPassage = 100
+        EnregistrerSurPassage(100)
         Passage(300)
         Passage(600, 77)
         Filmer(0, 1000)
@@ -234,9 +220,7 @@ Public Class SignetTests
     ''' </summary>
     <Fact>
     Public Sub PassageDansUneFenetreDejaEcriteMarqueLImageExistante()
-        F.FichierCamera.EnregistrerSiPassage = True
-        F.FichierCamera.MemoireTamponAvantPassage = 200
-        F.FichierCamera.MemoireTamponApresPassage = 200
+        EnregistrerSurPassage(200)
         F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(500), 0, EnumFlag.Photocellule)
         F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(600), 9, EnumFlag.Transpondeur)
         Filmer(0, 1200)
@@ -248,9 +232,7 @@ Public Class SignetTests
 
     <Fact>
     Public Sub SignetEnAttentePassageGardeSaFenetre()
-        F.FichierCamera.EnregistrerSiPassage = True
-        F.FichierCamera.MemoireTamponAvantPassage = 200
-        F.FichierCamera.MemoireTamponApresPassage = 200
+        EnregistrerSurPassage(200)
         Filmer(0, 500)
         F.FichierCamera.AjouterSignet()
         Filmer(600, 1000)
@@ -266,9 +248,7 @@ Public Class SignetTests
     Public Sub PassagesIgnores()
         F.Parametres.CanauxActifs(2) = False
         F.Parametres.EnregistrementSiTranspondeur = False
-        F.FichierCamera.EnregistrerSiPassage = True
-        F.FichierCamera.MemoireTamponAvantPassage = 0
-        F.FichierCamera.MemoireTamponApresPassage = 0
+        EnregistrerSurPassage(0)
         Passage(100, 0, 2)
         Passage(200, 5)
         GetType(Camera).GetField("_Connecte", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(F.Camera, False)
