@@ -182,16 +182,13 @@ Public Class ChronometreTests
 #Region "Passages"
 
     ''' <summary>
-    ''' Un passage par protocole (ordinaux 0 à 7) : canal B03 ou 3e canal, transpondeur 123,
-    ''' 10:20:30.456. Les protocoles 0 et 4 n'ont que la liaison série : leur trame passe par
-    ''' ObtenirPassage.
+    ''' Un passage par protocole réseau (ordinaux 1 à 3 et 5 à 7) : canal B03 ou 3e canal,
+    ''' transpondeur 123, 10:20:30.456. Les protocoles 0 et 4 (série) : ChronometreSerieTests.
     ''' </summary>
     <Theory>
-    <InlineData(0, "<105    10:20:30.456 ", 1, 5)>
     <InlineData(1, "<B03 000123 10:20:30.456 ", 4, 123)>
     <InlineData(2, "<B03 000123 10:20:30.456 ", 4, 123)>
     <InlineData(3, "<B0360540108271075000606425B0", 4, 123)>
-    <InlineData(4, "$010000007B023817784020", 0, 123)>
     <InlineData(5, "TN 00010123  3 10:20:30.456", 2, 123)>
     <InlineData(6, "TN 0123 0000103 10:20:30.456", 2, 123)>
     <InlineData(7, "3C-01-00-7B-0A-14-1E-2D-06-28-14-00-00-7B-3E", 0, 123)>
@@ -200,10 +197,6 @@ Public Class ChronometreTests
         Dim p As Systeme.EnumProtocole = CType(Protocole, Systeme.EnumProtocole)
 
         Select Case Protocole
-            Case 0, 4
-                Dim Chrono As New Systeme
-                Chrono.OuvrirConnexion("127.0.0.1", PORT_APPAREIL, p)
-                Passage = Chrono.ObtenirPassage(Trame)
             Case 5, 6
                 Dim Ecoute As New TcpListener(IPAddress.Loopback, PORT_TCP)
                 Ecoute.Start()
