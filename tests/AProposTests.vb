@@ -34,7 +34,7 @@ Public Class AProposTests
         Next
 
         Assert.Equal(1, Copies)
-        Assert.Contains("(v1.0.0)", Titre)
+        Assert.Contains("(v" & CameraRecorder.My.MyProject.Application.Info.Version.ToString(3) & ")", Titre)
         Assert.Contains("Copyright", Titre)
     End Sub
 

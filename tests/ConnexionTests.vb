@@ -269,6 +269,9 @@ Public Class ConnexionTests
     ''' </summary>
     <Fact>
     Public Sub SerialPortEchange()
+        ' Des liens restés d'un socat arrêté brutalement pointeraient vers des pty disparus.
+        IO.File.Delete("/tmp/lib-pty-a")
+        IO.File.Delete("/tmp/lib-pty-b")
         Dim Socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=/tmp/lib-pty-a pty,raw,echo=0,link=/tmp/lib-pty-b") With {.UseShellExecute = False})
         Dim Port As New SerialPort
         Dim Changements As Integer

@@ -59,7 +59,7 @@ sleep 1
 set -o pipefail
 SUMMARY=$(mktemp)
 LD_PRELOAD="$ROOT/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-  "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none "$@" | tee "$SUMMARY"
+  "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none -noappdomain "$@" | tee "$SUMMARY"
 # The plain closing line: passed = total - errors - failed - skipped.
 sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$SUMMARY" |
   awk '{ printf "%d passed, %d failed, %d skipped\n", $1-$2-$3-$4, $2+$3, $4 }'
