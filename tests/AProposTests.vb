@@ -8,6 +8,29 @@ Imports CameraRecorder
 Public Class AProposTests
 
     <Fact>
+    Public Sub LicenceChangeeMessageReessayerPuisAnnuler()
+        Dim Main As FormMain = Principale()
+        ' Comme si le dongle avait été là : la vérification suivante (changement de périphérique)
+        ' le trouve absent et demande Réessayer/Annuler.
+        ModuleDris.Dris.ret_code = 0
+        Using Boites As New Fenetres With {.Reponse = DialogResult.Retry}
+            Using Bascule As New Timer With {.Interval = 50}
+                AddHandler Bascule.Tick, Sub()
+                                             If Boites.Titres.Count > 0 Then Boites.Reponse = DialogResult.Cancel
+                                         End Sub
+                Bascule.Start()
+                GetType(FormMain).GetMethod("VerifierLicence", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, Nothing)
+            End Using
+            ' Réessayer vérifie à nouveau : un second message, puis Annuler.
+            Assert.True(Boites.Titres.Count >= 2)
+            Assert.Contains(CameraRecorder.My.Resources.lang.MessageAucunDongle & " (" & ModuleDris.Dris.ret_code & ")", Boites.Textes(1))
+        End Using
+        Assert.NotEqual(0, ModuleDris.Dris.ret_code)
+        Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, Main.tslLicence.Text)
+        Assert.False(Main.tsmiEnregistrer.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub MenuAideAProposEtDongleUneSeuleCopie()
         Dim Main As FormMain = Principale()
         Dim Titre As String = Nothing
