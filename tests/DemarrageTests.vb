@@ -33,6 +33,9 @@ Public Class DemarrageTests
             Assert.NotEqual(0, CameraRecorder.ModuleDris.Dris.ret_code)
             Assert.Equal(CameraRecorder.My.Resources.lang.VersionDemonstration, Principale.tslLicence.Text)
             Assert.False(Principale.tsmiEnregistrer.Enabled)
+            ' La caméra (le stand-in, adresse MAC non listée) est refusée : le message est attendu
+            ' ici, non dans un test suivant.
+            Assert.True(Attendre(Function() Boites.Textes.Any(Function(t) t.Contains(CameraRecorder.My.Resources.lang.MessageCameraNonValide))))
 
             ' Quitter écrit les paramètres.
             File.Delete(FichierParametres)
@@ -40,6 +43,7 @@ Public Class DemarrageTests
             Assert.Contains("<ImagesSeconde>7</ImagesSeconde>", File.ReadAllText(FichierParametres))
         Finally
             Boites.Dispose()
+            CameraRecorder.My.MyProject.Forms.m_FormMain?.Camera.FermerConnexion()
             CameraRecorder.My.MyProject.Forms.FormMain = Nothing
             If Not Splash.IsDisposed Then Splash.Dispose()
             For Each f In New String() {FichierCam, Path.ChangeExtension(FichierCam, ".dat")}

@@ -7,17 +7,9 @@ Imports System.Threading
 ''' </summary>
 Friend Module Outils
 
-    ''' <summary>
-    ''' Minuteur toujours armé une fois démarré : sous Mono, Application.DoEvents peut attendre sans
-    ''' fin le message suivant quand l'événement X en attente ne visait plus aucune fenêtre (celles
-    ''' d'un test fini) ; son tic le réveille.
-    ''' </summary>
-    Private ReadOnly Reveil As New System.Windows.Forms.Timer With {.Interval = 100}
-
     ''' <summary>Fait tourner la boucle de messages jusqu'à la condition ou au délai.</summary>
     Friend Function Attendre(ByVal Condition As Func(Of Boolean), Optional ByVal DelaiMs As Integer = 10000) As Boolean
         Dim Chrono As Stopwatch = Stopwatch.StartNew()
-        Reveil.Start()
         While Not Condition() AndAlso Chrono.ElapsedMilliseconds < DelaiMs
             Application.DoEvents()
             Thread.Sleep(20)
@@ -36,7 +28,6 @@ Friend Module Outils
     ''' </summary>
     Friend Function Principale(Optional ByVal Reglages As Action(Of CameraRecorder.Parametres) = Nothing) As CameraRecorder.FormMain
         CameraRecorder.My.MyProject.Forms.FormMain = Nothing
-        Reveil.Start()
         Dim F As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
         If Reglages IsNot Nothing Then Reglages(F.Parametres)
         F.Show()

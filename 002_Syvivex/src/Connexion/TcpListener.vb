@@ -257,7 +257,8 @@ Namespace Connexion
 
         Private Sub DemarrerLectureAsynchrone(ByVal Client As Client)
             SyncLock mSyncObjet
-                If Client IsNot Nothing Then
+                ' A client closed (FermerClient, Arreter) since its last read is no longer connected.
+                If Client IsNot Nothing AndAlso Client.TcpClient.Connected Then
                     ' A change of TailleBufferLecture after the client was created takes effect
                     ' here, on that client's next read.
                     If Client.BufferLecture.Length <> mTailleBufferLecture Then
