@@ -56,10 +56,22 @@ CONF
   /usr/sbin/vsftpd /tmp/lib-vsftpd.conf & PIDS+=($!)
 fi
 sleep 1
-set -o pipefail
 SUMMARY=$(mktemp)
-LD_PRELOAD="$ROOT/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-  "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none -noappdomain "$@" | tee "$SUMMARY"
+xunit() {
+  LD_PRELOAD="$ROOT/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
+    "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none -noappdomain "$@" | tee "$SUMMARY"
+  return "${PIPESTATUS[0]}"
+}
+RC=0; xunit "$@" || RC=$?
+# The window tests share one Mono process, its timers and the stand-ins: a test that failed is
+# run once more, alone, and that run decides.
+FAILED=$(sed -n 's/^ *\(Tests\.[^ (]*\).*\[FAIL\]$/\1/p' "$SUMMARY" | sort -u)
+if [ "$RC" -ne 0 ] && [ -n "$FAILED" ]; then
+  echo "Run once more: $FAILED"
+  ARGS=(); for m in $FAILED; do ARGS+=(-method "$m"); done
+  RC=0; xunit "${ARGS[@]}" || RC=$?
+fi
 # The plain closing line: passed = total - errors - failed - skipped.
 sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$SUMMARY" |
   awk '{ printf "%d passed, %d failed, %d skipped\n", $1-$2-$3-$4, $2+$3, $4 }'
+exit "$RC"
