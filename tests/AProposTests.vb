@@ -6,6 +6,15 @@ Imports CameraRecorder
 ''' vérification de licence, menu des langues, journal des exceptions.
 ''' </summary>
 Public Class AProposTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' La fenêtre principale laissée est libérée : finalisée à la sortie de Mono, sa zone de zoom
+    ''' (ToolStripTextBox) se mesurerait sans GDI+ et l'exception finirait le processus.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+    End Sub
 
     <Fact>
     Public Sub LicenceChangeeMessageReessayerPuisAnnuler()

@@ -8,6 +8,15 @@ Imports CameraRecorder
 ''' ("1" appuyé, "0" relâché), comme le stand-in stubs/BoutonPoussoirStub.
 ''' </summary>
 Public Class BoutonPoussoirTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' La fenêtre principale laissée est libérée : finalisée à la sortie de Mono, sa zone de zoom
+    ''' (ToolStripTextBox) se mesurerait sans GDI+ et l'exception finirait le processus.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+    End Sub
 
     Friend Const PORT As String = "/tmp/bouton-test-tty"
     Private Const APPAREIL As String = "/tmp/bouton-test-dev"
