@@ -85,6 +85,22 @@ Public Class AProposTests
         Return Ids.ToArray()
     End Function
 
+    ''' <summary>
+    ''' La vérification chronométrée d'un enregistrement (FichierCamera), sans la bibliothèque du
+    ''' dongle, finit le processus (Tests.exe, voir Enfant) avant sa ligne suivante.
+    ''' </summary>
+    <Fact>
+    Public Sub VerificationChronometreeSansDongleFinitLeProcessus()
+        Dim Programme As String = New Uri(GetType(AProposTests).Assembly.CodeBase).LocalPath
+        Using P As Process = Process.Start(New ProcessStartInfo("mono", """" & Programme & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim Erreurs = P.StandardError.ReadToEndAsync()
+            Assert.Equal("", P.StandardOutput.ReadToEnd())
+            Assert.True(P.WaitForExit(30000))
+            Assert.Equal("", Erreurs.Result)
+            Assert.Equal(0, P.ExitCode)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub LangueChoisieAppliqueeEtEnregistree()
         Dim Main As FormMain = Principale()
@@ -125,3 +141,14 @@ Public Class AProposTests
     End Sub
 
 End Class
+
+''' <summary>
+''' Point d'entrée de Tests.exe lancé seul (processus enfant) : la vérification chronométrée de la
+''' licence d'un FichierCamera, puis une ligne qu'un refus ne laisse pas écrire.
+''' </summary>
+Friend Module Enfant
+    Sub Main()
+        GetType(FichierCamera).GetMethod("VerifierMemoireTampon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New FichierCamera(), New Object() {False})
+        Console.WriteLine("Enregistrement poursuivi")
+    End Sub
+End Module

@@ -59,7 +59,7 @@ sleep 1
 SUMMARY=$(mktemp)
 xunit() {
   LD_PRELOAD="$ROOT/stubs/BoutonPoussoirStub/bin/Debug/net48/ptymodem.so" mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-    "$ROOT/tests/bin/Debug/net48/Tests.dll" -parallel none -noappdomain "$@" | tee "$SUMMARY"
+    "$ROOT/tests/bin/Debug/net48/Tests.exe" -parallel none -noappdomain "$@" | tee "$SUMMARY"
   return "${PIPESTATUS[0]}"
 }
 RC=0; xunit "$@" || RC=$?

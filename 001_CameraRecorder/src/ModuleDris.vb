@@ -29,7 +29,18 @@ Module ModuleDris
     Public Dris As StructDris
     Public NomDongle As String = ""
 
-    Public Declare Function DDProtCheck32 Lib "DDProtCheck32.dll" (ByRef Dris As StructDris, ByVal Donnees As Object) As Integer
+    Private Declare Function DDProtCheck32Natif Lib "DDProtCheck32.dll" Alias "DDProtCheck32" (ByRef Dris As StructDris, ByVal Donnees As Object) As Integer
+
+    ''' <summary>
+    ''' Appelle la bibliothèque du dongle ; absente, elle répond comme sans dongle.
+    ''' </summary>
+    Public Function DDProtCheck32(ByRef Dris As StructDris, ByVal Donnees As Object) As Integer
+        Try
+            Return DDProtCheck32Natif(Dris, Donnees)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            Return CODE_AUCUN_DONGLE
+        End Try
+    End Function
 
     ''' <summary>
     ''' Remplit la structure de valeurs aléatoires.
@@ -77,11 +88,7 @@ Module ModuleDris
         Dris.flags = 129
         SetAltLicenceName(Dris, My.Application.Info.AssemblyName)
 
-        Try
-            Resultat = DDProtCheck32(Dris, Nothing)
-        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
-            Resultat = CODE_AUCUN_DONGLE
-        End Try
+        Resultat = DDProtCheck32(Dris, Nothing)
         If Resultat <> 0 Then Dris.ret_code = Resultat
 
         If Dris.ret_code = 0 AndAlso Dris.sdsn = 11087 Then
