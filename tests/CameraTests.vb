@@ -85,6 +85,12 @@ Public Class CameraTests
             ' L'image affichée suit les images reçues.
             Dim Image As Image = Main.pbImage.Image
             Assert.True(Attendre(Function() Main.pbImage.Image IsNot Image))
+            ' Au rythme demandé : une image par lecture d'en-tête et une par lecture d'image en
+            ' donneraient la moitié.
+            Dim Nombre As Integer = 0
+            AddHandler Main.Camera.ImagesRecues, Sub(s, e) Threading.Interlocked.Add(Nombre, e.ImagesRecues.Length)
+            Attendre(3000)
+            Assert.InRange(Nombre, 24, 31)
         Finally
             FermerFormMain(Main)
         End Try

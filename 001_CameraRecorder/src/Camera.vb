@@ -404,7 +404,11 @@ Public Class Camera
                 ConnexionHttp.IndexBuffer += NbOctetsLus
                 If ConnexionHttp.Commande = EnumCommande.LireVideoMjpg Then
                     Dim IndexBuffer As Integer
+                    ' Chaque en-tête et chaque image complets déjà dans le buffer sont traités
+                    ' avant la lecture suivante.
+                    Do
                     If _TailleImage = 0 Then
+                        If ConnexionHttp.IndexBuffer = 0 Then Exit Do
                         IndexBuffer = RechercheIndexBuffer(ConnexionHttp.Buffer, New Byte() {13, 10, 13, 10}, 0, ConnexionHttp.IndexBuffer - 1)
                         If IndexBuffer <> -1 Then
                             _IndexImage = IndexBuffer + 4
@@ -414,6 +418,7 @@ Public Class Camera
                                 Integer.TryParse(_Encodage.GetString(ConnexionHttp.Buffer, IndexBuffer, _IndexImage - 4 - IndexBuffer), _TailleImage)
                             End If
                         End If
+                        If _TailleImage = 0 Then Exit Do
                     Else
                         If ConnexionHttp.IndexBuffer - _IndexImage >= _TailleImage Then
                             Dim ImageRecue As New ImageRecue(_TailleImage, _DateHeureConnexion.Add(_StopWatch.Elapsed))
@@ -452,8 +457,11 @@ Suite:
                                     EnvoyerCommandeRtsp(ConnexionRtsp.EnumCommande.GetParameter)
                                 End If
                             End If
+                        Else
+                            Exit Do
                         End If
                     End If
+                    Loop
                 End If
                 DemarrerLectureAsynchrone(ConnexionHttp)
             Else
