@@ -255,6 +255,29 @@ Public Class ControlesTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Les designers règlent ItemHeight = 13 : en DrawMode.Normal, la liste ouverte montre quand
+    ''' même le texte de ses éléments (Mono n'en écrit aucun dans une ligne plus basse que la police).
+    ''' </summary>
+    <Fact>
+    Public Sub ComboBoxListeOuverteLisible()
+        Dim Liste As New Syvivex.Controles.ComboBox With {.Width = 200, .ItemHeight = 13, .DropDownStyle = ComboBoxStyle.DropDownList, .ForeColor = Color.Red}
+        Liste.Items.AddRange({"640x480", "320x240"})
+        Dim f = Afficher(Liste)
+        Try
+            Liste.DroppedDown = True
+            Attendre()
+            Dim b As New Bitmap(Liste.Width, 40)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.CopyFromScreen(Liste.PointToScreen(New Point(0, Liste.Height)), Point.Empty, b.Size)
+            End Using
+            Assert.True(Contient(b, Color.Red))
+        Finally
+            Liste.DroppedDown = False
+            f.Dispose()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub FontComboBoxEtColorComboBox()
         Dim Polices As New FontComboBox With {.Width = 250, .ForeColor = Color.Blue}

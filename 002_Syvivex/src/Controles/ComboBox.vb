@@ -93,6 +93,19 @@ Public Class ComboBox
         End Set
     End Property
 
+    ''' <summary>
+    ''' Windows ignores ItemHeight in DrawMode.Normal; so does this control, since Mono applies it to
+    ''' the open list's rows and writes no text in a row lower than the font.
+    ''' </summary>
+    Public Shadows Property ItemHeight() As Integer
+        Get
+            Return MyBase.ItemHeight
+        End Get
+        Set(ByVal value As Integer)
+            If Me.DrawMode <> DrawMode.Normal Then MyBase.ItemHeight = value
+        End Set
+    End Property
+
     Public Property UtiliserGDI() As Boolean
         Get
             Return _UtiliserGdi
@@ -106,7 +119,7 @@ Public Class ComboBox
 
     Public Sub New()
         MyBase.DoubleBuffered = False
-        Me.ItemHeight = 16
+        MyBase.ItemHeight = 16
         _ImageList = Nothing
         _MenuDeroule = False
         _ActiverTexteInformation = False
