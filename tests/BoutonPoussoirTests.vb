@@ -4,8 +4,9 @@ Imports CameraRecorder
 
 ''' <summary>
 ''' Bouton poussoir sur port série (issue 8). La paire de pty est faite par tests/run.sh (socat) :
-''' le programme lit /tmp/bouton-test-tty, le test écrit l'état du bouton sur /tmp/bouton-test-dev
-''' ("1" appuyé, "0" relâché), comme le stand-in stubs/BoutonPoussoirStub.
+''' le programme lit /dev/ttyUSB-bouton-test (un nom que Mono liste), le test écrit l'état du
+''' bouton sur /tmp/bouton-test-dev ("1" appuyé, "0" relâché), comme le stand-in
+''' stubs/BoutonPoussoirStub.
 ''' </summary>
 Public Class BoutonPoussoirTests
     Implements IDisposable
@@ -18,7 +19,7 @@ Public Class BoutonPoussoirTests
         CameraRecorder.My.MyProject.Forms.FormMain = Nothing
     End Sub
 
-    Friend Const PORT As String = "/tmp/bouton-test-tty"
+    Friend Const PORT As String = "/dev/ttyUSB-bouton-test"
     Private Const APPAREIL As String = "/tmp/bouton-test-dev"
 
     Friend Shared Sub Bouton(ByVal Etat As String)
@@ -41,9 +42,8 @@ Public Class BoutonPoussoirTests
                                 If Etape = 0 Then
                                     Etape = 1
                                     D.chkActiver.Checked = True
-                                    ' Mono ne liste que /dev/ttyS*, ttyUSB*, ttyACM* : le pty est ajouté à la liste.
                                     D.btRafraichirPortSerie.PerformClick()
-                                    If Not D.cbPortSerie.Items.Contains(PORT) Then D.cbPortSerie.Items.Add(PORT)
+                                    ' Le port du stand-in est choisi dans la liste, comme un utilisateur.
                                     D.cbPortSerie.SelectedItem = PORT
                                     D.btTester.PerformClick()
                                     Assert.False(D.Enabled)
@@ -69,6 +69,24 @@ Public Class BoutonPoussoirTests
             Main.Parametres.ActiverBoutonPoussoir = False
             Parametres.Ecrire(Main.Parametres)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Quitter ferme le bouton poussoir, et sa lecture en attente finit avec le port : sinon la
+    ''' fermeture l'attendrait 3 s et, sous Mono, le processus ne finirait pas.
+    ''' </summary>
+    <Fact>
+    Public Sub QuitterFermeLePortSansLectureEnAttente()
+        Dim Main As FormMain = Principale()
+        Main.BoutonPoussoir.OuvrirConnexion(PORT, Syvivex.Controles.BoutonPoussoirRS232.EnumMode.Latchet)
+        Assert.True(Main.BoutonPoussoir.EstConnecte)
+        Dim Chrono As Stopwatch = Stopwatch.StartNew()
+        Using New Fenetres With {.Reponse = DialogResult.Yes}
+            Main.Close()
+        End Using
+        Assert.True(Main.IsDisposed)
+        Assert.False(Main.BoutonPoussoir.EstConnecte)
+        Assert.InRange(Chrono.ElapsedMilliseconds, 0, 2500)
     End Sub
 
     <Fact>

@@ -7,7 +7,7 @@ ROOT=$(pwd)
 export MONO_IOMAP=all
 dotnet build CameraRecorder.slnx -nologo -v q
 PIDS=()
-trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; done' EXIT
+trap 'for p in "${PIDS[@]:-}"; do [ -n "$p" ] && kill "$p" 2>/dev/null || true; done; rm -f /dev/ttyUSB-bouton-test' EXIT
 if [ -z "${DISPLAY:-}" ]; then
   Xvfb :91 -screen 0 1280x1024x24 >/dev/null 2>&1 & PIDS+=($!)
   export DISPLAY=:91
@@ -21,8 +21,9 @@ mono "$STUB" -p 5 -u 2024 -a 2025 -t 2026 -m 2027 </dev/null >/tmp/chrono-stub-5
 # Stand-in for the IP camera (HTTP 127.0.0.1:80, RTSP 127.0.0.1:554), user and password of the
 # program's default settings.
 mono stubs/CameraStub/bin/Debug/net48/CameraStub.exe root PASSWORD_PLACEHOLDER >/tmp/CameraStub-tests.log 2>&1 & PIDS+=($!)
-# Paire de pty du bouton poussoir (tests/BoutonPoussoirTests.vb) ; ptymodem.so laisse Mono ouvrir un pty.
-socat pty,raw,echo=0,link=/tmp/bouton-test-tty pty,raw,echo=0,link=/tmp/bouton-test-dev & PIDS+=($!)
+# Paire de pty du bouton poussoir (tests/BoutonPoussoirTests.vb), sous un nom que la liste des ports
+# de Mono montre ; ptymodem.so laisse Mono ouvrir un pty.
+socat pty,raw,echo=0,link=/dev/ttyUSB-bouton-test pty,raw,echo=0,link=/tmp/bouton-test-dev & PIDS+=($!)
 # Serveur FTP des tests FTP (vsftpd, 127.0.0.1:2121, compte local ftptest/ftptest, racine
 # /tmp/lib-ftp, passif 30000-30050).
 if command -v vsftpd >/dev/null 2>&1 || [ -x /usr/sbin/vsftpd ]; then

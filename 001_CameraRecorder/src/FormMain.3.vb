@@ -294,6 +294,7 @@ Partial Public Class FormMain
 
         FermerConnexionCamera()
         FermerConnexionChronometre()
+        BoutonPoussoir.FermerConnexion()
         FichierCamera.Fermer()
 
       Catch ex As Exception

@@ -122,6 +122,9 @@ Public Class SerialPort
         ' just before the first read is started.
         _SignalReception = New Threading.ManualResetEvent(True)
         _Connecte = False
+        ' Mono n'interrompt pas une lecture en attente quand le port se ferme : elle finit au plus
+        ' tard au bout de ReadTimeout (relancée tant que le port est ouvert).
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then MyBase.ReadTimeout = 500
     End Sub
 
     ''' <summary>
@@ -320,6 +323,8 @@ Public Class SerialPort
             Else
                 erreur = True
             End If
+        Catch ex As TimeoutException When MyBase.IsOpen
+            ' Rien reçu pendant ReadTimeout : la lecture est relancée.
         Catch ex As Exception
             TraceApp.Ecrire(Diagnostics.TraceLevel.Info, ex)
             erreur = True
@@ -348,7 +353,7 @@ Public Class SerialPort
 
 
     ''' <summary>
-    ''' Envoie Asynchrone des données
+    ''' Envoie des données : elles sont écrites sur le port avant le retour.
     ''' </summary>
     ''' <param name="Texte">Données sous forme de Texte à émmetre</param>
     Public Sub EnvoyerDonnees(Texte As String)
@@ -357,7 +362,7 @@ Public Class SerialPort
 
 
     ''' <summary>
-    ''' Envoie Asynchrone des données
+    ''' Envoie des données : elles sont écrites sur le port avant le retour.
     ''' </summary>
     ''' <param name="Octets">Données sous forme d'un tableau d'octet à émettre</param>
     Public Sub EnvoyerDonnees(Octets As Byte())
@@ -366,7 +371,7 @@ Public Class SerialPort
 
 
     ''' <summary>
-    '''   Envoie Asynchrone des données
+    ''' Envoie des données : elles sont écrites sur le port avant le retour.
     ''' </summary>
     ''' <param name="Octets"> Données sous forme d'un tableau d'octet à émettre</param>
     '''   <param name="Index"> Index sur le tableau à partir du quelle commence les données à émettre</param>
