@@ -13,7 +13,7 @@ Public Class AProposTests
     ''' (ToolStripTextBox) se mesurerait sans GDI+ et l'exception finirait le processus.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        LibererPrincipale()
     End Sub
 
     <Fact>

@@ -16,7 +16,7 @@ Public Class BoutonPoussoirTests
     ''' (ToolStripTextBox) se mesurerait sans GDI+ et l'exception finirait le processus.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        LibererPrincipale()
     End Sub
 
     Friend Const PORT As String = "/dev/ttyUSB-bouton-test"

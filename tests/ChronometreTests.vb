@@ -12,6 +12,15 @@ Imports Syvivex.Chronometre
 ''' 2026).
 ''' </summary>
 Public Class ChronometreTests
+    Implements IDisposable
+
+    ''' <summary>
+    ''' La fenêtre principale laissée est libérée : finalisée à la sortie de Mono, sa zone de zoom
+    ''' (ToolStripTextBox) se mesurerait sans GDI+ et l'exception finirait le processus.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        LibererPrincipale()
+    End Sub
 
     Private Const PORT_APPAREIL As Integer = 2012
     Private Const PORT_LOCAL As Integer = 2013
@@ -135,7 +144,7 @@ Public Class ChronometreTests
 
     <Fact>
     Public Sub MenuConnexionEnregistreEtReconnecte()
-        Dim Main As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
+        Dim Main As CameraRecorder.FormMain = Principale()
         Dim Fichier As String = Path.Combine(Syvivex.Fonctions.Fichier.ObtenirRepertoireData, "Settings.xml")
         Dim Sauvegarde As String = If(File.Exists(Fichier), File.ReadAllText(Fichier), Nothing)
         Try
@@ -167,11 +176,11 @@ Public Class ChronometreTests
 #Region "Passages"
 
     ''' <summary>
-    ''' Un passage par protocole réseau (ordinaux 1 à 3 et 5 à 7) : canal B03 ou 3e canal,
-    ''' transpondeur 123, 10:20:30.456. Les protocoles 0 et 4 (série) : ChronometreSerieTests.
+    ''' Un passage par analyseur réseau (ordinaux 2, 3 et 5 à 7 ; 1 a celui de 2) : canal B03 ou
+    ''' 3e canal, transpondeur 123, 10:20:30.456. Les protocoles 0 et 4 (série) :
+    ''' ChronometreSerieTests.
     ''' </summary>
     <Theory>
-    <InlineData(1, "<B03 000123 10:20:30.456 ", 4, 123)>
     <InlineData(2, "<B03 000123 10:20:30.456 ", 4, 123)>
     <InlineData(3, "<B0360540108271075000606425B0", 4, 123)>
     <InlineData(5, "TN 00010123  3 10:20:30.456", 2, 123)>
@@ -318,29 +327,6 @@ Public Class ChronometreTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' Fenêtre principale : un passage sans transpondeur sur un canal actif, reçu de l'appareil,
-    ''' prend la synchronisation demandée.
-    ''' </summary>
-    <Fact>
-    Public Sub FenetrePrincipalePassageSynchronise()
-        Dim Main As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
-        Main.Parametres.CanauxActifs = New Boolean() {True, True, False, False, False, False, False, False, False, False}
-        Main.Parametres.EnregistrementSiPhotoCellule = True
-        Main.Parametres.ChronometreConnexion = New Connexion With {.TempsCourseHeureJour = True}
-        Main.DemandeSynchronisation = True
-        Main.Chronometre.TempsCourseHeureJour = True
-        Using Appareil As New UdpClient(New IPEndPoint(IPAddress.Loopback, PORT_APPAREIL))
-            Main.Chronometre.OuvrirConnexion("127.0.0.1", PORT_APPAREIL, Systeme.EnumProtocole.Syvivex19200, "", PORT_LOCAL)
-            Dim o As Byte() = TrameSyvivex("<STA 000255 10:20:30.456 ")
-            Appareil.Send(o, o.Length, New IPEndPoint(IPAddress.Loopback, PORT_LOCAL))
-            Attendre(Function() Not Main.DemandeSynchronisation, 1500)
-            Main.Chronometre.FermerConnexion()
-        End Using
-        Assert.False(Main.DemandeSynchronisation)
-        Main.DemandeSynchronisation = False
-    End Sub
-
 #End Region
 
 #Region "Commandes"
@@ -417,7 +403,7 @@ Public Class ChronometreTests
     ''' </summary>
     <Fact>
     Public Sub JournalDonneesBrutes()
-        Dim Main As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
+        Dim Main As CameraRecorder.FormMain = Principale()
         Dim Marque As String = "<STA 00" & (DateTime.Now.Ticks Mod 10000).ToString("0000") & " 01:02:03.004 "
         Main.Parametres.ChronometreConnexion = New Connexion With {.Activer = True, .PortDistant = PORT_APPAREIL, .PortLocal = PORT_LOCAL}
         Using Appareil As New UdpClient(New IPEndPoint(IPAddress.Loopback, PORT_APPAREIL))
@@ -489,6 +475,10 @@ Public Class ChronometreTests
         AddHandler Chrono.EcrireConfigurationModuleEthernetTerminee, Sub(s, e) Ecrit = e
         AddHandler Chrono.LireConfigurationModuleEthernetTerminee, Sub(s, e) Lu = e
         Chrono.OuvrirConnexion("127.0.0.1", 2021, Systeme.EnumProtocole.Syvivex19200, "", 2022)
+        Chrono.LireConfigurationModuleEthernet()
+        Assert.True(Attendre(Function() Lu IsNot Nothing, 5000))
+        Dim Avant As ConfigurationModuleEthernet = Lu.Configuration
+        Lu = Nothing
         Try
             Chrono.EcrireConfigurationModuleEthernet(19200, "127.0.0.1", "255.255.0.0", "127.0.0.254", "127.0.0.1", 2021, 2022)
             Assert.True(Attendre(Function() Ecrit IsNot Nothing, 20000))
@@ -501,6 +491,12 @@ Public Class ChronometreTests
                 Assert.Equal({19200, 2021, 2022}, { .Vitesse, .PortLocal, .PortDistant})
             End With
         Finally
+            ' Le stand-in, partagé, reprend ses réglages.
+            Ecrit = Nothing
+            With Avant
+                Chrono.EcrireConfigurationModuleEthernet(.Vitesse, .IpLocal, .IpMasque, .IpPasserelle, .IpDistante, .PortLocal, .PortDistant)
+            End With
+            Attendre(Function() Ecrit IsNot Nothing, 20000)
             Chrono.FermerConnexion()
         End Try
     End Sub

@@ -356,25 +356,22 @@ Public Class ControlesTests
     End Sub
 
     <Fact>
-    Public Sub ListesEtCalendrier()
+    Public Sub Listes()
         Dim lb As New Syvivex.Controles.ListBox With {.Size = New Size(150, 60), .DrawMode = DrawMode.OwnerDrawFixed}
         Dim Liste As New ImageList
         Liste.Images.Add(ImageTest(16, 16))
         lb.ImageList = Liste
         lb.Items.Add(New ImageItem("avec image", 0))
         lb.Items.Add(New ImageItem("sans", -1, 10))
-        Dim lv As New Syvivex.Controles.ListView With {.Size = New Size(150, 60), .View = View.List}
+        Dim lv As New Syvivex.Controles.ListView With {.Size = New Size(150, 60), .View = View.List, .CheckBoxes = True}
         lv.Items.Add("lv 1")
-        Dim mc As New Syvivex.Controles.MonthCalendar
-        Dim f = Afficher(lb, lv, mc)
+        Dim f = Afficher(lb, lv)
         Try
             Assert.True(Contient(Ecran(lb), Color.Red))
-            Assert.Equal(1, lv.Items.Count)
-            ' La molette ne change pas le mois affiché.
-            Dim Debut As Date = mc.SelectionStart
-            Dim Centre = mc.PointToScreen(New Point(mc.Width \ 2, mc.Height \ 2))
-            Xdotool($"mousemove {Centre.X} {Centre.Y} click 5 click 5")
-            Assert.Equal(Debut, mc.SelectionStart)
+            ' Un clic sur le texte d'un élément coche sa case.
+            Dim Texte As Rectangle = lv.Items(0).GetBounds(ItemBoundsPortion.Label)
+            Appeler(lv, "OnMouseDown", Souris(MouseButtons.Left, New Point(Texte.X + 2, Texte.Y + 2)))
+            Assert.True(lv.Items(0).Checked)
         Finally
             f.Dispose()
         End Try

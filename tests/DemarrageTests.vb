@@ -12,7 +12,7 @@ Public Class DemarrageTests
         File.WriteAllText(FichierParametres, "<?xml version=""1.0""?><Parametres><FichierCamera>" & FichierCam & "</FichierCamera><AdresseIp>127.0.0.1</AdresseIp><ImagesSeconde>7</ImagesSeconde></Parametres>")
 
         ' Démarrage comme le programme : pas encore de fenêtre principale.
-        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        LibererPrincipale()
         CameraRecorder.My.MyProject.Forms.FormAPropos = Nothing
         Dim Splash As CameraRecorder.FormAPropos = CameraRecorder.My.MyProject.Forms.FormAPropos
         Dim Boites As New Fenetres
@@ -44,7 +44,7 @@ Public Class DemarrageTests
         Finally
             Boites.Dispose()
             CameraRecorder.My.MyProject.Forms.m_FormMain?.Camera.FermerConnexion()
-            CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+            LibererPrincipale()
             If Not Splash.IsDisposed Then Splash.Dispose()
             For Each f In New String() {FichierCam, Path.ChangeExtension(FichierCam, ".dat")}
                 If File.Exists(f) Then File.Delete(f)

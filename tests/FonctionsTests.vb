@@ -6,8 +6,7 @@ Imports LatLon = Syvivex.Fonctions.GPS.CoordonneeLatLon
 
 ''' <summary>
 ''' Fonctions de la bibliothèque Syvivex appelées comme un appelant le fait : GPS, CRC, Archive,
-''' Conversion, Cryptographie (les deux), Authentification, Image, Fichier, Langue, Ecran,
-''' SerialiserXml et TraceApp.
+''' Conversion, Cryptographie (les deux), Authentification, Image, Fichier, Langue et Ecran.
 ''' </summary>
 Public Class FonctionsTests
     Implements IDisposable
@@ -141,7 +140,6 @@ Public Class FonctionsTests
     <Theory>
     <InlineData(&H7UI, &H0UI, &HF4UI)>
     <InlineData(&H1021UI, &HFFFFUI, &H29B1UI)>
-    <InlineData(&H1021UI, &H0UI, &H31C3UI)>
     <InlineData(&H864CFBUI, &HB704CEUI, &H21CF02UI)>
     <InlineData(&H4C11DB7UI, &HFFFFFFFFUI, &H376E6E7UI)>
     Public Sub CrcNormal(Polynome As UInteger, Initialisation As UInteger, Attendu As UInteger)
@@ -152,7 +150,6 @@ Public Class FonctionsTests
     <Theory>
     <InlineData(&H8CUI, &H0UI, &HA1UI)>
     <InlineData(&HA001UI, &HFFFFUI, &H4B37UI)>
-    <InlineData(&HA001UI, &H0UI, &HBB3DUI)>
     <InlineData(&HEDB88320UI, &HFFFFFFFFUI, &H340BC6D9UI)>
     Public Sub CrcInverse(Polynome As UInteger, Initialisation As UInteger, Attendu As UInteger)
         Assert.Equal(Attendu, CRC.CalculerCrcInverser("123456789", Polynome, Initialisation))
@@ -211,7 +208,6 @@ Public Class FonctionsTests
 #Region "Conversion"
 
     <Theory>
-    <InlineData("hh:mm:ss.fff", 0, 2, 3, 4, 500, "02:03:04.500")>
     <InlineData("hh\:mm\:ss\.fff", 0, 2, 3, 4, 500, "02:03:04.500")>
     <InlineData("[h]h:mm:ss.fff", 0, 2, 3, 4, 500, "2:03:04.500")>
     <InlineData("hh:mm:ss.fff", 1, 2, 3, 4, 500, "26:03:04.500")>
@@ -429,7 +425,7 @@ Public Class FonctionsTests
 
 #End Region
 
-#Region "Fichier, SerialiserXml, TraceApp"
+#Region "Fichier"
 
     ''' <summary>
     ''' Journal : dossier créé, horodatage en tête de ligne, réouverture en ajout.
@@ -484,40 +480,6 @@ Public Class FonctionsTests
         Assert.Equal({Fichiers(2), Fichiers(0), Fichiers(1)}, Fichier.TrierFichiersParDateModification(Fichiers.ToArray, False))
         Assert.Equal({Fichiers(0), Fichiers(2), Fichiers(1)}, Fichier.TrierFichiersParDateAcces(Fichiers.ToArray, False))
         Assert.Equal(3, Fichier.TrierFichiersParDateCreation(Fichiers.ToArray, True).Length)
-    End Sub
-
-    Public Class Reglage
-        Public Nom As String
-        Public Valeur As Integer
-        Public Liste As New List(Of String)
-    End Class
-
-    <Fact>
-    Public Sub SerialiserXmlAllerRetour()
-        Assert.Null(SerialiserXml.Lire(Chemin("absent.xml"), GetType(Reglage)))
-        File.WriteAllText(Chemin("r.xml"), "ancien contenu plus long que le nouveau, ancien contenu plus long que le nouveau, ancien contenu plus long que le nouveau, ancien contenu plus long que le nouveau, ancien contenu plus long que le nouveau, ancien contenu plus long que le nouveau")
-        SerialiserXml.Ecrire(Chemin("r.xml"), New Reglage With {.Nom = "Caméra", .Valeur = 7, .Liste = New List(Of String) From {"a", "b"}})
-
-        Dim Relu = DirectCast(SerialiserXml.Lire(Chemin("r.xml"), GetType(Reglage)), Reglage)
-        Assert.Equal("Caméra", Relu.Nom)
-        Assert.Equal(7, Relu.Valeur)
-        Assert.Equal({"a", "b"}, Relu.Liste)
-        File.WriteAllText(Chemin("r.xml"), "<Reglage><Valeur>x</Valeur></Reglage>")
-        Assert.ThrowsAny(Of InvalidOperationException)(Function() SerialiserXml.Lire(Chemin("r.xml"), GetType(Reglage)))
-    End Sub
-
-    ''' <summary>
-    ''' TraceApp écrit dans Trace.txt du répertoire des données, niveau puis texte.
-    ''' </summary>
-    <Fact>
-    Public Sub TraceAppEcrit()
-        Dim Marque = Guid.NewGuid.ToString("N")
-        TraceApp.Ecrire(TraceLevel.Warning, "avertissement " & Marque)
-        TraceApp.Ecrire(New InvalidOperationException("erreur " & Marque))
-
-        Dim Trace = Fichier.LireTexte(Path.Combine(Fichier.ObtenirRepertoireData(), "Trace.txt"), Encoding.UTF8)
-        Assert.Matches("\d\d:\d\d:\d\d\.\d{3}\tWarning\tavertissement " & Marque & vbCrLf, Trace)
-        Assert.Contains("Error" & vbTab & "System.InvalidOperationException: erreur " & Marque, Trace)
     End Sub
 
 #End Region

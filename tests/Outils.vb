@@ -27,13 +27,22 @@ Friend Module Outils
     ''' laissée est libérée : son Load ne reviendrait pas), ses paramètres réglés, affichée.
     ''' </summary>
     Friend Function Principale(Optional ByVal Reglages As Action(Of CameraRecorder.Parametres) = Nothing) As CameraRecorder.FormMain
-        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        LibererPrincipale()
         Dim F As CameraRecorder.FormMain = CameraRecorder.My.MyProject.Forms.FormMain
         If Reglages IsNot Nothing Then Reglages(F.Parametres)
         F.Show()
         Application.DoEvents()
         Return F
     End Function
+
+    ''' <summary>
+    ''' Libère la FormMain par défaut, son fichier caméra fermé d'abord : Dispose ne le ferme pas, et
+    ''' une autre fenêtre ne pourrait pas ouvrir le même fichier (celui par défaut est par minute).
+    ''' </summary>
+    Friend Sub LibererPrincipale()
+        CameraRecorder.My.MyProject.Forms.m_FormMain?.FichierCamera.Fermer()
+        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+    End Sub
 
     ''' <summary>
     ''' Clique Menu et passe une fois à Reponse la première fenêtre modale qu'il ouvre (dialogue) ;

@@ -35,7 +35,7 @@ Public MustInherit Class BancFormMain
     Public Sub Dispose() Implements IDisposable.Dispose
         F.dgvEnregistrementsFiltres.ClearSelection()
         F.FichierCamera.Fermer()
-        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        LibererPrincipale()
         CameraRecorder.My.MyProject.Forms.FormAPropos = Nothing
         If _ReglagesSauves IsNot Nothing Then File.WriteAllBytes(_Reglages, _ReglagesSauves)
         Directory.Delete(Dossier, True)
