@@ -29,10 +29,9 @@ Public Class CameraTests
 
     Private Shared Sub FermerFormMain(ByVal Main As FormMain)
         Main.Camera.FermerConnexion()
-        Main.FichierCamera.Fermer()
-        File.Delete(Main.Parametres.FichierCamera)
         ' Dispose sans Close : pas de question "quitter ?".
-        CameraRecorder.My.MyProject.Forms.FormMain = Nothing
+        LibererPrincipale()
+        File.Delete(Main.Parametres.FichierCamera)
     End Sub
 
     <Fact>

@@ -34,7 +34,6 @@ Public MustInherit Class BancFormMain
 
     Public Sub Dispose() Implements IDisposable.Dispose
         F.dgvEnregistrementsFiltres.ClearSelection()
-        F.FichierCamera.Fermer()
         LibererPrincipale()
         CameraRecorder.My.MyProject.Forms.FormAPropos = Nothing
         If _ReglagesSauves IsNot Nothing Then File.WriteAllBytes(_Reglages, _ReglagesSauves)
