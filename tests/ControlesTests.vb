@@ -250,6 +250,16 @@ Public Class ControlesTests
             Assert.Equal("deux", Indice.SelectedItem)
             Indice.ChargerItems({"b", "c"}, "absent")
             Assert.Equal(0, Indice.SelectedIndex)
+
+            ' Chargé hors focus pendant que l'indice est affiché : l'élément choisi remplace l'indice.
+            Indice.Text = ""
+            Autre.Focus()
+            Attendre()
+            Assert.True(Indice.TexteInformationAffiche)
+            Indice.ChargerItems({"un", "deux"}, "deux")
+            Assert.Equal("deux", Indice.Text)
+            Assert.False(Indice.TexteInformationAffiche)
+            Assert.Equal(Indice.CouleurTexte, Indice.ForeColor)
         Finally
             f.Dispose()
         End Try

@@ -140,9 +140,9 @@ Public Class ComboBox
         ' Only the editable DropDown style has a text area that can hold a hint.
         If _ActiverTexteInformation AndAlso Me.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown Then
             If Not Focused Then
-                ' The hint is shown only when there is no text and a non-empty hint exists, and it
-                ' is never applied twice.
-                If Not _TexteInformationAffiche AndAlso Me.Text = "" AndAlso Me.TexteInformation <> "" Then
+                ' The hint is shown only when there is no text and a non-empty hint exists; a hint
+                ' already shown is applied again so a new hint text or colour shows.
+                If (_TexteInformationAffiche OrElse Me.Text = "") AndAlso Me.TexteInformation <> "" Then
                     _TexteInformationAffiche = True
                     Me.Text = _TexteInformation
                     Me.ForeColor = _CouleurTexteInformation
@@ -156,6 +156,11 @@ Public Class ComboBox
                 ' The text is selected on every focus, so typing replaces the whole content.
                 MyBase.SelectAll()
             End If
+        ElseIf _TexteInformationAffiche Then
+            ' A hint turned off is removed.
+            _TexteInformationAffiche = False
+            Me.Text = ""
+            Me.ForeColor = _CouleurTexte
         End If
 
         _AutoriserOnTextChanged = True
@@ -174,6 +179,11 @@ Public Class ComboBox
     End Sub
 
     Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
+        ' Text set from code, a selection for example, replaces a shown hint.
+        If _AutoriserOnTextChanged AndAlso _TexteInformationAffiche Then
+            _TexteInformationAffiche = False
+            Me.ForeColor = _CouleurTexte
+        End If
         If _AutoriserOnTextChanged Then MyBase.OnTextChanged(e)
     End Sub
 

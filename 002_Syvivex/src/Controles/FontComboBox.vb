@@ -139,6 +139,7 @@ Namespace Controles
                     Else
                         TailleMethode = e.Graphics.MeasureString(Libelle, Police).Height
                     End If
+                    Police.Dispose()
 
                     If Not _UtiliserPoliceControl Then
                         ' Scales the font so its line fills the item. For example, size 9 with a
