@@ -230,13 +230,13 @@ Public Class Button
 
         Dim BrosseDegrade As LinearGradientBrush = Nothing
         Dim BrosseTexte As Brush = Nothing
-        Dim Contour As GraphicsPath
+        Dim Contour As GraphicsPath = Nothing
         Dim RectangleImage As Rectangle
         Dim RectangleTexte As Rectangle
         Dim FormaterTexte As StringFormat = Nothing
 
         ' Any exception while drawing is caught and dropped, leaving whatever was already drawn.
-        ' The Finally block still disposes the brushes and the format.
+        ' The Finally block still disposes the brushes, the outline and the format.
         Try
             'Effacer le fond
             e.Graphics.Clear(Color.Transparent)
@@ -394,6 +394,7 @@ Public Class Button
         Finally
             ' Each object is disposed only if it was created. The format and the text brush exist
             ' only on the DrawString path.
+            If Not Contour Is Nothing Then Contour.Dispose()
             If Not FormaterTexte Is Nothing Then FormaterTexte.Dispose()
             If Not BrosseDegrade Is Nothing Then BrosseDegrade.Dispose()
             If Not BrosseTexte Is Nothing Then BrosseTexte.Dispose()

@@ -214,6 +214,7 @@ Public Class ColorComboBox
                     sf.LineAlignment = StringAlignment.Center
                     sf.Trimming = StringTrimming.EllipsisCharacter
                     sf.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.LineLimit
+                    sb.Dispose()
                     sb = New SolidBrush(e.ForeColor)
                     e.Graphics.DrawString(ItemImage.Valeur, e.Font, sb, RectTexte, sf)
                 End If

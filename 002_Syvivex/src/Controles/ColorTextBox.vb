@@ -39,12 +39,14 @@ Public Class ColorTextBox
         End Get
         Set(ByVal value As Color)
             ' Color 255, 128, 0 is written as FF8000. Writing Text also runs
-            ' txtCouleur_TextChanged, which parses the text back.
+            ' txtCouleur_TextChanged, which parses the text back and raises ColorChanged, so it is
+            ' raised here only when the text stays the same.
             If _Couleur <> value Then
                 _Couleur = value
+                Dim Texte As String = _txtCouleur.Text
                 _txtCouleur.Text = _Couleur.R.ToString("X2") & _Couleur.G.ToString("X2") & _Couleur.B.ToString("X2")
                 Invalidate()
-                RaiseEvent ColorChanged(Me, New EventArgs)
+                If _txtCouleur.Text = Texte Then RaiseEvent ColorChanged(Me, New EventArgs)
             End If
         End Set
     End Property
@@ -66,7 +68,7 @@ Public Class ColorTextBox
                 Case BorderStyle.FixedSingle
                     cp.Style = cp.Style Or &H800000
                 Case BorderStyle.Fixed3D
-                    cp.ExStyle = cp.ExStyle Or &H20000
+                    cp.ExStyle = cp.ExStyle Or &H200
             End Select
 
             Return cp
@@ -93,7 +95,7 @@ Public Class ColorTextBox
 
         ' Setting ClientSize in the constructor triggers layout before the text box exists.
         If _txtCouleur IsNot Nothing Then
-            _txtCouleur.Size = New Size(ClientSize.Width - _txtCouleur.Location.X, ClientSize.Height)
+            _txtCouleur.Size = New Size(ClientSize.Width - (_RectCouleur.Right + MARGES), ClientSize.Height)
             _txtCouleur.Location = New Point(_RectCouleur.Right + MARGES, (ClientSize.Height - _txtCouleur.Height) \ 2)
         End If
 

@@ -201,7 +201,7 @@ Namespace Controles
                         FormatTexte.Trimming = StringTrimming.EllipsisCharacter
                         FormatTexte.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.LineLimit
 
-                        BrosseTexte = New SolidBrush(Me.ForeColor)
+                        BrosseTexte = New SolidBrush(_TextColor)
 
                         e.Graphics.DrawString(_Text, _TextFont, BrosseTexte, RectangleBordureTexte, FormatTexte)
                     End If

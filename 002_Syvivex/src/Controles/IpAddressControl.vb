@@ -155,7 +155,7 @@ Namespace Controles
         ' ****************************************************************************
 
         Private Sub CalculerValeur()
-            Dim vide() As Byte = New Byte(3) {}
+            Dim Ancienne() As Byte = CType(_Valeur.Clone(), Byte())
 
             ' Wrap around like the field selection: -1 becomes 255 and 256 becomes 0.
             If _Nombre < 0 Then
@@ -173,7 +173,7 @@ Namespace Controles
             SelectionnerChamps()
 
             ' Informer de la modification de l'adresse IP uniquement si un champ a effectivement été modifié
-            If Not _Valeur.Equals(vide) Then
+            If Not _Valeur.SequenceEqual(Ancienne) Then
                 RaiseEvent ValueChanged(Me, New EventArgs)
             End If
         End Sub

@@ -97,7 +97,7 @@ Namespace Controles
                     Case Windows.Forms.BorderStyle.FixedSingle
                         cp.Style = cp.Style Or &H800000
                     Case Windows.Forms.BorderStyle.Fixed3D
-                        cp.ExStyle = cp.ExStyle Or &H20000
+                        cp.ExStyle = cp.ExStyle Or &H200
                 End Select
 
                 Return cp

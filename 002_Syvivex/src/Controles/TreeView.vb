@@ -112,7 +112,8 @@ Public Class TreeView : Inherits Windows.Forms.TreeView
 	End Sub
 
 	Protected Overrides Sub OnBeforeCollapse(ByVal e As TreeViewCancelEventArgs)
-		' The flag comes from OnMouseDown, where two or more clicks count as a double click.
+		' The flag comes from OnMouseDown, where two or more clicks count as a double click, and
+		' OnMouseUp clears it.
 		If _DoubleClic = True AndAlso _EmpecherDevelopperReduireDoubleClic = True Then
 			e.Cancel = True
 		End If
@@ -147,6 +148,12 @@ Public Class TreeView : Inherits Windows.Forms.TreeView
 		End If
 
 		MyBase.OnMouseDown(e)
+	End Sub
+
+	Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+		' The double click has expanded or collapsed by now; the keyboard and the code may again.
+		_DoubleClic = False
+		MyBase.OnMouseUp(e)
 	End Sub
 
 	Protected Overrides Sub OnNodeMouseClick(ByVal e As TreeNodeMouseClickEventArgs)
