@@ -109,7 +109,7 @@ Namespace Controles
                         ' FixedSingle and Fixed3D add different style bits; None adds none.
                         cp.Style = cp.Style Or &H800000
                     Case BorderStyle.Fixed3D
-                        cp.ExStyle = cp.ExStyle Or &H20000
+                        cp.ExStyle = cp.ExStyle Or &H200
                 End Select
                 Return cp
             End Get

@@ -91,7 +91,7 @@ Namespace Controles
                         cp.Style = (cp.Style Or &H800000)
 
                     Case BorderStyle.Fixed3D
-                        cp.ExStyle = (cp.ExStyle Or &H20000)
+                        cp.ExStyle = (cp.ExStyle Or &H200)
 
                 End Select
 
