@@ -45,6 +45,27 @@ Public Class ControlesSaisieTests
     End Sub
 
     <Fact>
+    Public Sub DateTimeControlMoisAvantJourEtMolette()
+        Dim d As New DateTimeControl With {.Width = 250, .Format = "MM/dd/yyyy"}
+        Dim f = Afficher(d)
+        Try
+            ' Mois avant jour : du 31 janvier, le mois suivant donne le dernier jour de février.
+            d.Value = New Date(2024, 1, 31)
+            Touche(d, Keys.Up)
+            Assert.Equal(New Date(2024, 2, 29), d.Value)
+            ' Un cran de molette avance le champ d'une unité, puis un clic après le texte choisit
+            ' l'année.
+            Appeler(d, "OnMouseWheel", Souris(MouseButtons.None, New Point(5, 5), 120))
+            Assert.Equal(New Date(2024, 3, 29), d.Value)
+            Appeler(d, "OnMouseDown", Souris(MouseButtons.Left, New Point(200, 5)))
+            Touche(d, Keys.Up)
+            Assert.Equal(New Date(2025, 3, 29), d.Value)
+        Finally
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TimeSpanControlSaisieParChamps()
         Dim t As New TimeSpanControl With {.Width = 200}
         Dim Changements As Integer = 0
@@ -75,6 +96,34 @@ Public Class ControlesSaisieTests
             t.ReadOnly = True
             t.UpButton()
             Assert.Equal(TimeSpan.FromMinutes(-5), t.Value)
+        Finally
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TimeSpanControlTotauxSigneEtMolette()
+        Dim t As New TimeSpanControl With {.Width = 200, .AutoriserValeurNegatif = True}
+        Dim Changements As Integer = 0
+        AddHandler t.ValueChanged, Sub() Changements += 1
+        Dim f = Afficher(t)
+        Try
+            ' Le premier champ montre le total : 25 heures, 100 heures, 75 minutes.
+            t.Value = New TimeSpan(1, 1, 2, 3)
+            Assert.Equal(" 25 : 02 : 03 . 000", t.Text)
+            t.Value = TimeSpan.FromHours(100)
+            Assert.Equal(" 100 : 00 : 00 . 000", t.Text)
+            ' Le signe (champ 0) change la valeur : ValueChanged est levé.
+            Touche(t, Keys.OemMinus)
+            Assert.Equal(TimeSpan.FromHours(-100), t.Value)
+            Assert.Equal(1, Changements)
+            ' Un cran de molette sur les heures les avance d'une seule unité.
+            Touche(t, Keys.Right)
+            Appeler(t, "OnMouseWheel", Souris(MouseButtons.None, New Point(5, 5), 120))
+            Assert.Equal(TimeSpan.FromHours(-101), t.Value)
+            t.Format = "mm : ss"
+            t.Value = TimeSpan.FromMinutes(75)
+            Assert.Equal(" 75 : 00", t.Text)
         Finally
             f.Dispose()
         End Try

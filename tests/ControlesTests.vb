@@ -356,6 +356,32 @@ Public Class ControlesTests
     End Sub
 
     <Fact>
+    Public Sub EtiquetteRepeinteParBande()
+        ' Une bande repeinte seule (découverte par une autre fenêtre) reçoit les mêmes pixels que
+        ' le dessin complet : dégradé, puis image et texte centrés.
+        Dim Degrade As New Syvivex.Controles.Label With {.Size = New Size(100, 30), .AppliquerDegrade = True, .Couleur1 = Color.Red, .Couleur2 = Color.Blue}
+        Dim Centre As New Syvivex.Controles.Label With {.Size = New Size(100, 30), .Text = "abc", .Image = ImageTest(16, 16), .TextAlign = ContentAlignment.MiddleCenter}
+        Dim Peindre = Function(l As Control, Bande As Rectangle) As Bitmap
+                          Dim b As New Bitmap(l.Width, l.Height)
+                          Using g As Graphics = Graphics.FromImage(b)
+                              g.Clear(Color.White)
+                              g.SetClip(Bande)
+                              Appeler(l, "OnPaint", New PaintEventArgs(g, Bande))
+                          End Using
+                          Return b
+                      End Function
+        For Each l As Control In {Degrade, Centre}
+            Dim Complet = Peindre(l, l.ClientRectangle)
+            Dim Bande = Peindre(l, New Rectangle(0, 0, 100, 10))
+            For x As Integer = 0 To 99
+                For y As Integer = 0 To 9
+                    Assert.True(Proche(Complet.GetPixel(x, y), Bande.GetPixel(x, y)), l.Text & " " & x & "," & y)
+                Next
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Listes()
         Dim lb As New Syvivex.Controles.ListBox With {.Size = New Size(150, 60), .DrawMode = DrawMode.OwnerDrawFixed}
         Dim Liste As New ImageList
@@ -372,6 +398,10 @@ Public Class ControlesTests
             Dim Texte As Rectangle = lv.Items(0).GetBounds(ItemBoundsPortion.Label)
             Appeler(lv, "OnMouseDown", Souris(MouseButtons.Left, New Point(Texte.X + 2, Texte.Y + 2)))
             Assert.True(lv.Items(0).Checked)
+            ' Un second clic rapide arrive en double-clic (WM_LBUTTONDBLCLK) : il décoche la case.
+            Dim Args As Object() = {Message.Create(lv.Handle, &H203, New IntPtr(1), New IntPtr(((Texte.Y + 2) << 16) Or (Texte.X + 2)))}
+            lv.GetType().GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lv, Args)
+            Assert.False(lv.Items(0).Checked)
         Finally
             f.Dispose()
         End Try

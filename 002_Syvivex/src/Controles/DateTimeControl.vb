@@ -314,7 +314,9 @@ Namespace Controles
                 End If
 
                 If _FormatChamps((i)).Format = "d"c Then
-                    _Valeur = _Valeur.AddDays(_FormatChamps((i)).Nombre - _Valeur.Day)
+                    ' A month field placed before the day may already have shortened the month, so
+                    ' the day is clamped to it: 31 then becomes 29 in February 2024.
+                    _Valeur = _Valeur.AddDays(Math.Min(_FormatChamps((i)).Nombre, DateTime.DaysInMonth(_Valeur.Year, _Valeur.Month)) - _Valeur.Day)
 
                 ElseIf _FormatChamps((i)).Format = "M"c Then
                     ' AddMonths clamps the day, so 31 January set to month 2 becomes the last day
@@ -435,7 +437,9 @@ Namespace Controles
 
             API.HideCaret(Me.Controls(1).Handle)
 
-            MyBase.OnMouseWheel(e)
+            ' The base gets a zero delta: otherwise it calls UpButton or DownButton again, which
+            ' steps the field once more and leaves _ClicBouton set.
+            MyBase.OnMouseWheel(New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, 0))
         End Sub
 
         Private Sub MouseMoveControl2(sender As Object, e As MouseEventArgs)

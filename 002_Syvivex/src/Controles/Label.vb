@@ -157,9 +157,9 @@ Namespace Controles
                 ' Peindre le fond
                 If ClientRectangle.Width > 1 AndAlso ClientRectangle.Height > 1 Then
                     If _AppliquerDegrade Then
-                        ' The layout below is computed from e.ClipRectangle, which equals the
-                        ' client area on a full repaint.
-                        FondDegrade = New LinearGradientBrush(e.ClipRectangle, _Couleur1, _Couleur2, _Degrade)
+                        ' The gradient and the layout below span the client area, so a partial
+                        ' repaint draws its strip as a full repaint would.
+                        FondDegrade = New LinearGradientBrush(ClientRectangle, _Couleur1, _Couleur2, _Degrade)
                         e.Graphics.FillRectangle(FondDegrade, e.ClipRectangle)
                     End If
 
@@ -170,10 +170,10 @@ Namespace Controles
                         RectangleImage = New Rectangle(0, 0, Image.Width, Image.Height)
                         ' The image keeps its own size at the top left, and the text gets the rest
                         ' of the width.
-                        RectangleTexte = New Rectangle(Image.Width, 0, e.ClipRectangle.Width - Image.Width, e.ClipRectangle.Height)
+                        RectangleTexte = New Rectangle(Image.Width, 0, ClientRectangle.Width - Image.Width, ClientRectangle.Height)
                     Else
                         RectangleImage = Rectangle.Empty
-                        RectangleTexte = e.ClipRectangle
+                        RectangleTexte = ClientRectangle
                     End If
 
                     ' Déterminer quelle méthode va être utilisée pour l'affichage du texte
@@ -209,7 +209,7 @@ Namespace Controles
                                 ' Centre image and text as one block: with a width of 200, an
                                 ' image of 16 and text of 80, both move 52 pixels right. A
                                 ' negative offset is ignored, so the block stays at the left.
-                                Décalage = (e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
+                                Décalage = (ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
                                 If Décalage > 0 Then
                                     RectangleImage.X += Décalage
                                     RectangleTexte.X += Décalage
@@ -222,7 +222,7 @@ Namespace Controles
                                 End If
                             ElseIf TextAlign = ContentAlignment.TopRight Then
                                 ' The same numbers give 104 pixels for right alignment.
-                                Décalage = e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width
+                                Décalage = ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width
                                 If Décalage > 0 Then
                                     RectangleImage.X += Décalage
                                     RectangleTexte.X += Décalage
@@ -251,7 +251,7 @@ Namespace Controles
                         Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
                             ' Déterminer l'alignement horizontal
                             If TextAlign = ContentAlignment.MiddleCenter Then
-                                Décalage = (e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
+                                Décalage = (ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
                                 If Décalage > 0 Then
                                     RectangleImage.X += Décalage
                                     RectangleTexte.X += Décalage
@@ -263,7 +263,7 @@ Namespace Controles
                                     StringFormatText.LineAlignment = StringAlignment.Center
                                 End If
                             ElseIf TextAlign = ContentAlignment.MiddleRight Then
-                                Décalage = e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width
+                                Décalage = ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width
                                 If Décalage > 0 Then
                                     RectangleImage.X += Décalage
                                     RectangleTexte.X += Décalage
@@ -283,18 +283,18 @@ Namespace Controles
                                 End If
                             End If
                             ' Déterminer l'alignement vertical
-                            Décalage = (e.ClipRectangle.Height - RectangleImage.Height) \ 2
+                            Décalage = (ClientRectangle.Height - RectangleImage.Height) \ 2
                             If Décalage > 0 Then
                                 RectangleImage.Y += Décalage
                             End If
-                            Décalage = (e.ClipRectangle.Height - RectangleTexte.Height) \ 2
+                            Décalage = (ClientRectangle.Height - RectangleTexte.Height) \ 2
                             If Décalage > 0 Then
                                 RectangleTexte.Y += Décalage
                             End If
                         Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
                             ' Déterminer l'alignement horizontal
                             If TextAlign = ContentAlignment.BottomCenter Then
-                                Décalage = (e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
+                                Décalage = (ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width) \ 2
                                 If Décalage > 0 Then
                                     RectangleImage.X += Décalage
                                     RectangleTexte.X += Décalage
@@ -306,7 +306,7 @@ Namespace Controles
                                     StringFormatText.LineAlignment = StringAlignment.Far
                                 End If
                             ElseIf TextAlign = ContentAlignment.BottomRight Then
-                                Décalage = e.ClipRectangle.Width - RectangleImage.Width - RectangleTexte.Width
+                                Décalage = ClientRectangle.Width - RectangleImage.Width - RectangleTexte.Width
                                 If Décalage > 0 Then
                                     RectangleImage.X += Décalage
                                     RectangleTexte.X += Décalage
@@ -326,11 +326,11 @@ Namespace Controles
                                 End If
                             End If
                             ' Déterminer l'alignement vertical
-                            Décalage = e.ClipRectangle.Height - RectangleImage.Height
+                            Décalage = ClientRectangle.Height - RectangleImage.Height
                             If Décalage > 0 Then
                                 RectangleImage.Y += Décalage
                             End If
-                            Décalage = e.ClipRectangle.Height - RectangleTexte.Height
+                            Décalage = ClientRectangle.Height - RectangleTexte.Height
                             If Décalage > 0 Then
                                 RectangleTexte.Y += Décalage
                             End If
@@ -356,7 +356,7 @@ Namespace Controles
                     End If
                 End If
             Catch ex As Exception
-
+                TraceApp.Ecrire(ex)
             Finally
                 If FondDegrade IsNot Nothing Then
                     FondDegrade.Dispose()

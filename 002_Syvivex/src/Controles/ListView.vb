@@ -30,10 +30,10 @@ Namespace Controles
         ' ****************************************************************************
 
         Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-            ' The double click never reaches the native list view, so only the two single clicks
-            ' act on the item.
+            ' The double click reaches the native list view and OnMouseDown as a second single
+            ' click, so only the two single clicks act on the item.
             If m.Msg = &H203 Then   ' WM_LBUTTONDBLCLK
-                Exit Sub
+                m.Msg = &H201       ' WM_LBUTTONDOWN
             End If
 
             MyBase.WndProc(m)

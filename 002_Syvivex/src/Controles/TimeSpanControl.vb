@@ -154,6 +154,8 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 			' Adds or removes the sign field at index 0, shifting every other field by one
 			' character.
 			_AutoriserValeurNegatif = value
+			' Without the sign field the value is its magnitude, as the text shows.
+			If value = False Then _ValeurNegative = False
 			InitialiserFormatChamps()
 			AfficherTexte()
 			SelectionnerChamps()
@@ -299,8 +301,8 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 		' value is rebuilt from zero, and each field adds the gap between its number and the
 		' matching part built so far.
 		Dim compteurFormat As Integer
-		' Previous magnitude, so that ValueChanged is raised only on change.
-		Dim Valeur As TimeSpan = _Valeur
+		' Previous value with its sign, so that ValueChanged is raised only on change.
+		Dim Valeur As TimeSpan = Value
 		_Valeur = TimeSpan.Zero
 		Dim Pf As Boolean = True
 
@@ -348,7 +350,7 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 		AfficherTexte()
 		SelectionnerChamps()
 
-		If _Valeur <> Valeur Then RaiseEvent ValueChanged(Me, New System.EventArgs)
+		If Value <> Valeur Then RaiseEvent ValueChanged(Me, New System.EventArgs)
 
 	End Sub
 
@@ -359,8 +361,20 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 		' Only space, colon and dot are escaped for the TimeSpan custom format. Any other literal
 		' must already be escaped in Format, or ToString throws FormatException.
 		Dim limitations, texte As String
+		' The first unit field holds the whole total (25 hours, 75 minutes), which the format
+		' letters would cut to 0 to 23 or 0 to 59: its letters become that number, quoted.
+		Dim Champs As FormatChamps = _FormatChamps.Find(Function(c) c.Format <> "-"c)
+		limitations = _Format
+		If Champs IsNot Nothing AndAlso Champs.Format <> "f"c Then
+			Dim Debut As Integer = If(_AutoriserValeurNegatif, Champs.IndexDebut - 1, Champs.IndexDebut)
+			Dim Fin As Integer = Debut
+			While Fin < _Format.Length AndAlso "hmsf".IndexOf(_Format.Chars(Fin)) <> -1
+				Fin += 1
+			End While
+			limitations = _Format.Remove(Debut, Fin - Debut).Insert(Debut, "'" & Champs.Nombre.ToString.PadLeft(Champs.Taille, "0"c) & "'")
+		End If
 		'limitations
-		limitations = _Format.Replace(" ", "\ ").Replace(":", "\:").Replace(".", "\.")
+		limitations = limitations.Replace(" ", "\ ").Replace(":", "\:").Replace(".", "\.")
 		texte = _Valeur.ToString(limitations)
 
 		' The sign character is always present, "-" or a space, so the fields keep their
@@ -443,7 +457,9 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 
 		'cache le caret
 		Fonctions.API.HideCaret(Me.Controls.Item(1).Handle)
-		MyBase.OnMouseWheel(e)
+		' delta nul pour la base : sinon elle rappelle UpButton ou DownButton, qui change le champ
+		' une seconde fois et laisse _ClicBouton levé
+		MyBase.OnMouseWheel(New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, 0))
 	End Sub
 
 	''' <summary>
@@ -570,14 +586,14 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 				ElseIf e.KeyCode = Keys.OemMinus OrElse
 							 e.KeyCode = Keys.Subtract Then
 					'active la valeur négative
-					If _Index = 0 Then
+					If _FormatChamps.Item(_Index).Format = "-"c Then
 						_FormatChamps.Item(_Index).Nombre = 1
 						Call CalculerValeur() : Call SelectionnerChamps()
 					End If
 				ElseIf e.KeyCode = Keys.Oemplus OrElse
 							 e.KeyCode = Keys.Add Then
 					'active la valeur positive
-					If _Index = 0 Then
+					If _FormatChamps.Item(_Index).Format = "-"c Then
 						_FormatChamps.Item(_Index).Nombre = 0
 						Call CalculerValeur() : Call SelectionnerChamps()
 					End If
@@ -616,13 +632,13 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 				_ResetNombreSaisie = False
 			ElseIf e.KeyChar = "-"c Then
 				'active la valeur négative
-				If _Index = 0 Then
+				If _FormatChamps.Item(_Index).Format = "-"c Then
 					_FormatChamps.Item(_Index).Nombre = 1
 					Call CalculerValeur() : Call SelectionnerChamps()
 				End If
 			ElseIf e.KeyChar = "+"c Then
 				'active la valeur positive
-				If _Index = 0 Then
+				If _FormatChamps.Item(_Index).Format = "-"c Then
 					_FormatChamps.Item(_Index).Nombre = 0
 					Call CalculerValeur() : Call SelectionnerChamps()
 				End If
