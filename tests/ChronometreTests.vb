@@ -127,6 +127,8 @@ Public Class ChronometreTests
             Form.ipAdresseDistante.Value = IPAddress.Loopback
             Form.numPortDistant.Value = PortDistant
             If PortLocal <> 0 Then Form.numPortLocal.Value = PortLocal
+            Dim Canaux As Boolean() = DirectCast(CameraRecorder.My.MyProject.Forms.FormMain.Parametres.CanauxActifs.Clone(), Boolean())
+            Form.lbCanauxActifs.SetItemChecked(0, Not Canaux(0))
             Dim Debut As DateTime = DateTime.Now
             Dim Titre As String
             Using Boites As New Fenetres
@@ -139,6 +141,8 @@ Public Class ChronometreTests
             Assert.Equal(If(Detecte, CameraRecorder.My.Resources.lang.Information, CameraRecorder.My.Resources.lang.Erreur), Titre)
             Assert.True(If(Detecte, Duree < 3, Duree >= 3))
             Form.Close()
+            ' Fermé sans OK : les canaux actifs sont ceux d'avant.
+            Assert.Equal(Canaux, CameraRecorder.My.MyProject.Forms.FormMain.Parametres.CanauxActifs)
         End Using
     End Sub
 

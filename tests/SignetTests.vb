@@ -229,6 +229,21 @@ Public Class SignetTests
         Assert.Equal(9, F.FichierCamera(1).Transpondeur)
     End Sub
 
+    ''' <summary>
+    ''' Une photocellule sur l'image déjà écrite d'un transpondeur garde son numéro.
+    ''' </summary>
+    <Fact>
+    Public Sub PhotocelluleSurImageDUnTranspondeurGardeSonNumero()
+        EnregistrerSurPassage(200)
+        F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(500), 9, EnumFlag.Transpondeur)
+        F.FichierCamera.EnregistrerMemoireTampon(T0.AddMilliseconds(500), 0, EnumFlag.Photocellule)
+        Filmer(0, 1000)
+
+        Assert.Equal(5, F.FichierCamera.NombreImages)   ' 300-700
+        Assert.Equal(CByte(EnumFlag.Transpondeur Or EnumFlag.Photocellule), F.FichierCamera(0).Flag)
+        Assert.Equal(9, F.FichierCamera(0).Transpondeur)
+    End Sub
+
     <Fact>
     Public Sub SignetEnAttentePassageGardeSaFenetre()
         EnregistrerSurPassage(200)

@@ -221,15 +221,15 @@ Public Class Camera
     End Sub
 
     Public Sub MiseAuPoint(ByVal Valeur As Integer)
-        RequeteGet(EnumCommande.Zoom, "rfocus=" & Valeur.ToString())
+        RequeteGet(EnumCommande.MiseAuPoint, "rfocus=" & Valeur.ToString())
     End Sub
 
     Public Sub Optique(ByVal Valeur As Integer)
-        RequeteGet(EnumCommande.Zoom, "riris=" & Valeur.ToString())
+        RequeteGet(EnumCommande.Optique, "riris=" & Valeur.ToString())
     End Sub
 
     Public Sub Luminosite(ByVal Valeur As Integer)
-        RequeteGet(EnumCommande.Zoom, "rbrightness=" & Valeur.ToString())
+        RequeteGet(EnumCommande.Luminosite, "rbrightness=" & Valeur.ToString())
     End Sub
 
     Public Sub MiseAuPointAutomatiqueOpticsSetup()
@@ -241,7 +241,7 @@ Public Class Camera
     End Sub
 
     Public Sub MiseAuPointOpticsSetup(ByVal Valeur As Integer)
-        RequeteGet(EnumCommande.ZoomOpticsSetup, "rfocus=" & (Valeur / 100).ToString(CultureInfo.InvariantCulture))
+        RequeteGet(EnumCommande.MiseAuPointOpticsSetup, "rfocus=" & (Valeur / 100).ToString(CultureInfo.InvariantCulture))
     End Sub
 
     Public Sub DetectionMouvementConfirmationVisuelle(ByVal Activer As Boolean)
@@ -269,7 +269,7 @@ Public Class Camera
                 Case EnumCommande.LireResolutions, EnumCommande.LireAdresseMac, EnumCommande.LirePtzSupport, EnumCommande.LireOpticsSetup
                     'http://<adresse>/axis-cgi/param.cgi?action=list&usergroup=admin&group=Network.eth0.MACAddress
                     ConnexionHttp.RequeteHttp = System.Net.HttpWebRequest.Create("http://" & _AdresseIp & "/axis-cgi/param.cgi?action=list&usergroup=admin&" & Arguments)
-                Case EnumCommande.Panoramique, EnumCommande.Inclinaison, EnumCommande.Zoom, EnumCommande.MiseAuPointAutomatique, EnumCommande.OptiqueAutomatique
+                Case EnumCommande.Panoramique, EnumCommande.Inclinaison, EnumCommande.Zoom, EnumCommande.Luminosite, EnumCommande.MiseAuPoint, EnumCommande.Optique, EnumCommande.MiseAuPointAutomatique, EnumCommande.OptiqueAutomatique
                     'http://<adresse>/axis-cgi/com/ptz.cgi?rpan=10
                     ConnexionHttp.RequeteHttp = System.Net.HttpWebRequest.Create("http://" & _AdresseIp & "/axis-cgi/com/ptz.cgi?" & Arguments)
                 Case EnumCommande.MiseAuPointAutomatiqueOpticsSetup, EnumCommande.MiseAuPointOpticsSetup, EnumCommande.ZoomOpticsSetup
@@ -555,7 +555,7 @@ Suite:
                     Champs = "Accept: application/sdp" & vbCrLf
                 Case EnumCommande.Setup
                     Authentification.method = "SETUP"
-                    Champs = "Transport: RTP/AVP/TCP;unicast" & vbCrLf & "Blocksize: 64000"
+                    Champs = "Transport: RTP/AVP/TCP;unicast" & vbCrLf & "Blocksize: 64000" & vbCrLf
                 Case EnumCommande.Play
                     Authentification.method = "PLAY"
                     Champs = "Session: " & Session & vbCrLf

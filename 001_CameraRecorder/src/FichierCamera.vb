@@ -632,7 +632,10 @@ Public Class FichierCamera
 							' window. Its flags are merged onto that record instead of writing a
 							' second image.
 							If Ecart < EcartMin Then
-								_Enregistrements(IndexEnregistrement).Transpondeur = _EnregistrementMemoireTampon(0).Transpondeur
+								' Un signet ou une photocellule (transpondeur 0) garde le transpondeur déjà enregistré.
+								If _EnregistrementMemoireTampon(0).Transpondeur <> 0 Then
+									_Enregistrements(IndexEnregistrement).Transpondeur = _EnregistrementMemoireTampon(0).Transpondeur
+								End If
 								_Enregistrements(IndexEnregistrement).Flag = _Enregistrements(IndexEnregistrement).Flag Or _EnregistrementMemoireTampon(0).Flag
 								EcrireEnregistrement(_Enregistrements(IndexEnregistrement))
 

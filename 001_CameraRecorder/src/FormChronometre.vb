@@ -156,7 +156,7 @@ Public Class FormChronometre
 
     End Sub
 
-    Private Sub EcrireDonnees()
+    Private Sub EcrireDonnees(Optional ByVal EcrireCanauxActifs As Boolean = True)
         Dim i As Integer
 
         With _ChronometreConnexion
@@ -172,6 +172,7 @@ Public Class FormChronometre
             .TempsCourseHeureJour = chkTempsCourseHeureJour.Checked
         End With
 
+        If Not EcrireCanauxActifs Then Exit Sub
         With FormMain.Parametres
             ' Entries past the list are cleared, e.g. with protocol 5 the 8 channels fill indexes
             ' 0 to 7 and every later entry becomes False.
@@ -256,7 +257,8 @@ Public Class FormChronometre
         Try
             _Test = False
             _DateHeureTest = Date.Now
-            Call EcrireDonnees()
+            ' The test writes only the connection copy; the shared active channels change only on OK.
+            Call EcrireDonnees(False)
 
             If _ChronometreConnexion.UtiliserPortSerie = True Then
                 _Chronometre.OuvrirConnexion(_ChronometreConnexion.PortSerie, _ChronometreConnexion.Protocole)

@@ -560,8 +560,8 @@ Partial Public Class FormMain
 
       For i As Integer = 0 To LigneIndexes.Length - 1
 
-        ' Each frame has its own Try, so a frame that cannot be read or written is skipped and the
-        ' rest of the selection still exports.
+        ' Each frame has its own Try, so a frame that cannot be read or written is traced and
+        ' skipped, and the rest of the selection still exports.
         Try
 
           Dim EnregistrementDepart As FichierCamera.Enregistrement = FichierCamera(LigneIndexes(i))
@@ -576,27 +576,31 @@ Partial Public Class FormMain
             Dim FileName As String = IO.Path.Combine(FolderBrowserDialog.SelectedPath, Recherche.DateHeure.ToString("yyyy_MM_dd HH_mm_ss_fff") & " - " & Recherche.TempsEcoule.ToString("hh\_mm\_ss\_fff") & " - " & Recherche.Index & ".jpg")
             Dim Image As System.Drawing.Bitmap = Syvivex.Fonctions.Image.ConvertirBitmap(Recherche.Octets)
             Dim Graphics As System.Drawing.Graphics = Drawing.Graphics.FromImage(Image)
-            ' This text is only drawn on the image, so slashes and colons are fine here, unlike in
-            ' the file name.
-            Dim TexteDate As String = Recherche.DateHeure.ToString("dd/MM/yyyy HH:mm:ss.fff")
-            Dim TexteTemps As String = TimeSpanToString(Recherche.TempsEcoule, "hh\:mm\:ss\.fff")
+            Try
+              ' This text is only drawn on the image, so slashes and colons are fine here, unlike in
+              ' the file name.
+              Dim TexteDate As String = Recherche.DateHeure.ToString("dd/MM/yyyy HH:mm:ss.fff")
+              Dim TexteTemps As String = TimeSpanToString(Recherche.TempsEcoule, "hh\:mm\:ss\.fff")
 
-            IncrusterLogo(Graphics, Image, TexteDate, TexteTemps)
-            Image.Save(FileName)
+              IncrusterLogo(Graphics, Image, TexteDate, TexteTemps)
+              Image.Save(FileName)
 
-            If Graphics IsNot Nothing Then
-              Graphics.Dispose()
-              Graphics = Nothing
-            End If
+            Finally
+              If Graphics IsNot Nothing Then
+                Graphics.Dispose()
+                Graphics = Nothing
+              End If
 
-            If Image IsNot Nothing Then
-              Image.Dispose()
-              Image = Nothing
-            End If
+              If Image IsNot Nothing Then
+                Image.Dispose()
+                Image = Nothing
+              End If
+            End Try
 
           End If
 
         Catch ex As Exception
+          EcrireException(ex, False)
         End Try
 
       Next

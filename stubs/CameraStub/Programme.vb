@@ -427,10 +427,10 @@ Module Programme
         Dim Tampon(4095) As Byte
         Try
             Do
-                ' Fin de requête : ligne vide ; une requête sans ligne vide (SETUP de Camera.vb) est
-                ' prise telle quelle quand rien ne suit pendant 300 ms après sa fin de ligne. Sans
-                ' requête pendant 60 s (timeout de la session), la session est fermée.
-                If Socket.Poll(If(Recu.Length = 0, 60000000, 300000), SelectMode.SelectRead) Then
+                ' Fin de requête : ligne vide, comme un vrai serveur RTSP (une requête sans ligne vide
+                ' reste en attente). Sans données pendant 60 s (timeout de la session), la session
+                ' est fermée.
+                If Socket.Poll(60000000, SelectMode.SelectRead) Then
                     Dim n As Integer = Socket.Receive(Tampon)
                     If n <= 0 Then Exit Do
                     Recu.Append(Encoding.UTF8.GetString(Tampon, 0, n))
@@ -442,11 +442,7 @@ Module Programme
                         Texte = Recu.ToString()
                         Index = Texte.IndexOf(vbCrLf & vbCrLf)
                     End While
-                ElseIf Recu.Length > 0 AndAlso Recu.ToString().EndsWith(vbCrLf) Then
-                    Dim Texte As String = Recu.ToString()
-                    Recu.Clear()
-                    RequeteRtsp(Session, Texte)
-                ElseIf Recu.Length = 0 Then
+                Else
                     Exit Do
                 End If
             Loop Until Session.Fermee
