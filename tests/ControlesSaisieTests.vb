@@ -142,8 +142,38 @@ Public Class ControlesSaisieTests
             b.ReadOnly = True
             Taper(b, "7")
             Assert.Equal(New Byte() {1, 2, 255}, b.Value)
+            ' Frappe réelle : le TextBox de base n'édite pas non plus le texte affiché.
+            Dim Saisie = b.PointToScreen(New Point(5, 5))
+            Xdotool($"mousemove {Saisie.X} {Saisie.Y} click 1 type --delay 50 zq")
+            Xdotool("key Delete BackSpace")
+            Assert.Equal("01 02 FF", b.Text)
             b.RemiseZero()
             Assert.Equal(New Byte() {0, 0, 0}, b.Value)
+        Finally
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ByteTextBoxLignesEtCollage()
+        Dim b As New ByteTextBox With {.OctetsParLigne = 2}
+        Dim f = Afficher(b)
+        Try
+            b.Multiline = True
+            ' 16 octets à 2 par ligne : 8 lignes ; le texte affiché, relu ou collé, redonne les octets.
+            b.Text = "00 01 02 03 04 05 06 07 08 09 0A 0B 0C 0D 0E 0F"
+            Assert.EndsWith("0A 0B" & vbCrLf & "0C 0D" & vbCrLf & "0E 0F", b.Text)
+            Dim Affiche As String = b.Text
+            b.Text = Affiche
+            Assert.Equal(Affiche, b.Text)
+            b.RemiseZero()
+            Clipboard.SetText(Affiche)
+            Touche(b, Keys.Control Or Keys.V)
+            Assert.Equal(Affiche, b.Text)
+            ' Sans octet, le collage est refusé.
+            b.TotalOctets = 0
+            Touche(b, Keys.Control Or Keys.V)
+            Assert.Equal("", b.Text)
         Finally
             f.Dispose()
         End Try

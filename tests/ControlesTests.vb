@@ -423,6 +423,9 @@ Public Class ControlesTests
             ' La police change les en-têtes, pas le contenu des pages.
             tc.Font = New Font(tc.Font.FontFamily, 14)
             Assert.Equal(Control.DefaultFont.Size, tc.TabPages(0).Font.Size)
+            ' Les onglets sont dessinés par le contrôle : l'onglet choisi (le 3e) dans sa couleur.
+            tc.CouleursOngletsSelection.AddRange({Color.Gray, Color.Gray, Color.Magenta})
+            Assert.True(Contient(Ecran(tc), Color.Magenta))
         Finally
             f.Dispose()
         End Try
@@ -454,6 +457,24 @@ Public Class ControlesTests
             Dim Frappe As New KeyEventArgs(Keys.B)
             Appeler(tb, "OnKeyDown", Frappe)
             Assert.True(Frappe.SuppressKeyPress)
+        Finally
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TextBoxCollerEtAnnulerUneSeuleFois()
+        Dim tb As New Syvivex.Controles.TextBox With {.Width = 150}
+        Dim f = Afficher(tb)
+        Try
+            ' Frappe réelle : Ctrl+V colle le texte une fois, Ctrl+Z annule ce collage.
+            Clipboard.SetText("ab")
+            Dim Saisie = tb.PointToScreen(New Point(5, 5))
+            Xdotool($"mousemove {Saisie.X} {Saisie.Y} click 1 type --delay 50 x")
+            Xdotool("key ctrl+v")
+            Assert.Equal("xab", tb.Text)
+            Xdotool("key ctrl+z")
+            Assert.Equal("x", tb.Text)
         Finally
             f.Dispose()
         End Try

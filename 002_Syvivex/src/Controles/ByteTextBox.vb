@@ -67,6 +67,7 @@ Public Class ByteTextBox
             Else
                 ReDim Preserve Me._Valeur(Me._TotalOctets - 1)
             End If
+            MesurerLargeurCaracteres()
             AfficherTexte()
         End Set
     End Property
@@ -95,14 +96,16 @@ Public Class ByteTextBox
             Else
                 Me._TotalOctets = 0
             End If
+            MesurerLargeurCaracteres()
             AfficherTexte()
         End Set
     End Property
 
     ''' <summary>
-    ''' Accepts hex tokens separated by "-" or " ", and "0A-ff 10" gives 0A FF 10. A token that does
-    ''' not parse, including the empty one between two separators, becomes 0 because TryParse sets
-    ''' val to 0 on failure. The byte count always equals the token count.
+    ''' Accepts hex tokens separated by "-", " " or a CrLf line break, so "0A-ff 10" gives 0A FF 10 and
+    ''' the shown text can be assigned back. A token that does not parse, including the empty one
+    ''' between two separators, becomes 0 because TryParse sets val to 0 on failure. The byte count
+    ''' always equals the token count.
     ''' </summary>
     <Browsable(False)> _
     Public Overrides Property Text() As String
@@ -115,7 +118,7 @@ Public Class ByteTextBox
                 Me._Valeur = Nothing
                 Me._TotalOctets = 0
             Else
-                Dim tabTexte() As String = value.Split(New Char() {"-"c, " "c})
+                Dim tabTexte() As String = value.Split(New String() {"-", " ", vbCrLf}, StringSplitOptions.None)
                 If tabTexte.Length Then
                     Dim val As Byte
                     Me._Valeur = New Byte(tabTexte.Length - 1) {}
@@ -258,8 +261,10 @@ Public Class ByteTextBox
                 ' becomes a two-character CrLf, which shifts the rest by one, hence the extra i +=
                 ' 1. With 2 bytes per line, "01 02 03 04" becomes "01 02", a line break, then "03
                 ' 04".
+                ' The loop bound is fixed at the start, so it counts the characters the line breaks
+                ' will add, one per full line before the last.
                 Dim longueurParLigne As Integer = Me._OctetsParLigne * 3
-                For i As Integer = longueurParLigne - 1 To MyString.Length - 1 Step longueurParLigne
+                For i As Integer = longueurParLigne - 1 To MyString.Length - 1 + (Me._TotalOctets - 1) \ Me._OctetsParLigne Step longueurParLigne
                     MyString.Replace(" ", vbCrLf, i, 1)
                     i += 1
                 Next
@@ -393,7 +398,7 @@ Public Class ByteTextBox
                     Dim TexteClipboard As String
                     If Clipboard.ContainsText(TextDataFormat.Text) Then
                         TexteClipboard = Clipboard.GetText(TextDataFormat.Text)
-                        If TexteClipboard.Split(New Char() {"-"c, " "c}).Length = Me._Valeur.Length Then
+                        If TexteClipboard.Split(New String() {"-", " ", vbCrLf}, StringSplitOptions.None).Length = Me._TotalOctets Then
                             Me.Text = TexteClipboard
                         End If
                     End If
@@ -451,6 +456,11 @@ Public Class ByteTextBox
                     e.SuppressKeyPress = True
                 End If
             End If
+        Else
+            ' In read-only mode every key is suppressed, after Ctrl+C above has run, so the base
+            ' TextBox never edits the text.
+            e.Handled = True
+            e.SuppressKeyPress = True
         End If
         MyBase.OnKeyDown(e)
     End Sub

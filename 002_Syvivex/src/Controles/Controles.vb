@@ -452,6 +452,8 @@ Namespace Controles
         '------------------------------------------------------------------------------------ SubNew
         Public Sub New()
             MyBase.DoubleBuffered = False
+            ' Without UserPaint the base control draws the tabs itself and OnPaint never runs.
+            Me.SetStyle(ControlStyles.UserPaint, True)
 
             _ArrondiOnglet = 20
             _EspacementOnglet = 10
@@ -618,12 +620,14 @@ Namespace Controles
                             If _UtiliserGdi Then
                                 CouleurTexteOnglet = _CouleurTexte
                             Else
+                                SolidBrush.Dispose()
                                 SolidBrush = New SolidBrush(_CouleurTexte)
                             End If
                         Else
                             If _UtiliserGdi Then
                                 CouleurTexteOnglet = SystemColors.GrayText
                             Else
+                                SolidBrush.Dispose()
                                 SolidBrush = New SolidBrush(SystemColors.GrayText)
                             End If
                         End If
@@ -640,6 +644,15 @@ Namespace Controles
                             e.Graphics.DrawString(Me.TabPages(i).Text, Me.Font, SolidBrush, RectangleTexte, StringFormat)
                         End If
                     End If
+
+                    ' Each tab's objects are disposed before the next tab replaces them; disposing
+                    ' them again in Finally does nothing.
+                    SolidBrush.Dispose()
+                    FormeOnglet.Dispose()
+                    FormeBordureOnglet.Dispose()
+                    RepeteBrush.Dispose()
+                    If StringFormat IsNot Nothing Then StringFormat.Dispose()
+                    If ImageOnglet IsNot Nothing Then ImageOnglet.Dispose()
                 Next i
 
             Catch ex As Exception
@@ -667,10 +680,12 @@ Namespace Controles
                     ' position.
                     If TabRectangle.Contains(CursorLocation) Then
                         FormeOnglet = ObtenirFormeOnglet(i)
-                        If Not FormeOnglet.IsVisible(CursorLocation) Then
-                            e.Cancel = True
-                            Exit For
-                        End If
+                        Using FormeOnglet
+                            If Not FormeOnglet.IsVisible(CursorLocation) Then
+                                e.Cancel = True
+                                Exit For
+                            End If
+                        End Using
                     End If
                 Next i
             End If
@@ -822,6 +837,11 @@ Namespace Controles
                     ' On focus, the placeholder is cleared and the content selected.
                     Me.SelectAll()
                 End If
+            ElseIf _TexteInformationAffiche Then
+                ' Disabling the placeholder while it shows removes it.
+                _TexteInformationAffiche = False
+                Me.Text = ""
+                Me.ForeColor = _CouleurTexte
             End If
 
             _AutoriserOnTextChanged = True
@@ -849,7 +869,8 @@ Namespace Controles
         End Sub
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
-            If e.Control Then
+            ' A shortcut already handled by a derived control, such as ByteTextBox, is not run again.
+            If e.Control AndAlso Not e.Handled Then
                 If e.KeyCode = Keys.A Then
                     Me.SelectionStart = 0
                     Me.SelectionLength = Me.Text.Length()
@@ -870,8 +891,14 @@ Namespace Controles
                             Me.Text = Me.Text.Substring(0, Me.MaxLength)
                         End If
                     End If
+                    ' Pasted above, so the base control must not paste again.
+                    e.SuppressKeyPress = True
+                    e.Handled = True
                 ElseIf e.KeyCode = Keys.Z Then
                     If Not _LectureSeule Then Me.Undo()
+                    ' Undone above, so the base control must not undo again.
+                    e.SuppressKeyPress = True
+                    e.Handled = True
                 End If
             End If
 
@@ -912,18 +939,26 @@ Namespace Controles
                 SelectionStart = 0
                 SelectionLength = 0
             End If
+            ' A placeholder on show is removed first, so the text is not appended after it.
+            If _TexteInformationAffiche Then
+                _AutoriserOnTextChanged = False
+                _TexteInformationAffiche = False
+                Me.Text = ""
+                Me.ForeColor = _CouleurTexte
+                _AutoriserOnTextChanged = True
+            End If
             If Me.Text.Length + Text.Length > Me.MaxLength Then
                 ' When the new total would exceed MaxLength, the old text is cut just after the
                 ' first line break found at or after MaxLength \ 10. This drops about a tenth of
                 ' the text while keeping whole lines. For example, with MaxLength 32767 the search
                 ' starts at 3276, and a break at 3300 keeps the text from 3302. With no break, the
-                ' cut falls at exactly 3276.
-                DebutLigne = Me.MaxLength \ 10
+                ' cut falls at exactly 3276. A text shorter than that is dropped whole.
+                DebutLigne = Math.Min(Me.MaxLength \ 10, Me.Text.Length)
                 DebutLigne = Me.Text.IndexOf(ChrW(13) & ChrW(10), DebutLigne)
                 If DebutLigne <> -1 Then
                     DebutLigne += 2
                 Else
-                    DebutLigne = Me.MaxLength \ 10
+                    DebutLigne = Math.Min(Me.MaxLength \ 10, Me.Text.Length)
                 End If
                 Me.Text = Me.Text.Substring(DebutLigne)
             End If
