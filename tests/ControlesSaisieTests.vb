@@ -145,7 +145,7 @@ Public Class ControlesSaisieTests
             ' Frappe réelle : le TextBox de base n'édite pas non plus le texte affiché.
             Dim Saisie = b.PointToScreen(New Point(5, 5))
             Xdotool($"mousemove {Saisie.X} {Saisie.Y} click 1 type --delay 50 zq")
-            Xdotool("key Delete BackSpace")
+            Xdotool("key Delete BackSpace mousemove 690 490")
             Assert.Equal("01 02 FF", b.Text)
             b.RemiseZero()
             Assert.Equal(New Byte() {0, 0, 0}, b.Value)

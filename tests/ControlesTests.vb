@@ -473,7 +473,7 @@ Public Class ControlesTests
             Xdotool($"mousemove {Saisie.X} {Saisie.Y} click 1 type --delay 50 x")
             Xdotool("key ctrl+v")
             Assert.Equal("xab", tb.Text)
-            Xdotool("key ctrl+z")
+            Xdotool("key ctrl+z mousemove 690 490")
             Assert.Equal("x", tb.Text)
         Finally
             f.Dispose()
