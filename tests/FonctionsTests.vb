@@ -42,6 +42,9 @@ Public Class FonctionsTests
     <InlineData("-45.51", -45.51)>
     <InlineData("+04530.6", 45.51)>
     <InlineData("45,51", 45.51)>
+    <InlineData("-45 30.6", -45.51)>
+    <InlineData("-45°30'36""", -45.51)>
+    <InlineData("-4530.6", -45.51)>
     <InlineData("", 0.0)>
     Public Sub GpsLireCoordonnee(Texte As String, Attendu As Double)
         Dim Coordonnee As New LatLon(Texte, Texte)
@@ -77,6 +80,8 @@ Public Class FonctionsTests
         Assert.Equal(111319.49, GPS.DistanceLoxodromique(New LatLon(0, 0), New LatLon(0, 1)), 1)
         ' L'antiméridien est franchi par le plus court chemin : 179° à -179° font 2°.
         Assert.Equal(2 * 111319.49, GPS.DistanceLoxodromique(New LatLon(0, 179), New LatLon(0, -179)), 0)
+        ' Deux points confondus : sin² + cos² vaut ici 1 + 2e-16 avant Acos.
+        Assert.Equal(0.0, GPS.DistanceLoiCosinus(New LatLon(0.08, 0), New LatLon(0.08, 0)))
     End Sub
 
     <Fact>
@@ -246,6 +251,7 @@ Public Class FonctionsTests
         Next
         Assert.Equal(3.14, Conversion.Tronquer(3.14159, 2))
         Assert.Equal(-2.5, Conversion.Tronquer(-2.567, 1))
+        Assert.Equal({0.29, 4.35}, {Conversion.Tronquer(0.29, 2), Conversion.Tronquer(4.35, 2)})
     End Sub
 
     ''' <summary>
@@ -310,13 +316,14 @@ Public Class FonctionsTests
     End Function
 
     ''' <summary>
-    ''' Réponse Digest (exemple de la RFC 2617 avec qop=auth, sans qop, MD5-sess) et texte de
-    ''' l'en-tête envoyé.
+    ''' Réponse Digest (exemple de la RFC 2617 avec qop=auth, sans qop, MD5-sess, auth-int à corps
+    ''' vide) et texte de l'en-tête envoyé.
     ''' </summary>
     <Theory>
     <InlineData("auth", "", "6629fae49393a05397450978507c4ef1")>
     <InlineData("", "", "670fd8c2df070c60b045671b8b24ff02")>
     <InlineData("auth", "MD5-sess", "8e3825c57e897f5a0dec6c2d4e5059d0")>
+    <InlineData("auth-int", "", "5e6610ecf9ba3017a4870ad48e3ad30b")>
     Public Sub AuthentificationDigest(Qop As String, Algorithme As String, Attendu As String)
         Assert.Equal(Attendu, AuthentificationRfc(Qop, Algorithme).response)
     End Sub
@@ -442,6 +449,25 @@ Public Class FonctionsTests
         Assert.Matches("^\uFEFF?\d\d:\d\d:\d\d\.\d{3}\tpremier\r\nsecond\r\n$", Fichier.LireTexte(Journal, Encoding.UTF8))
         Log.FermerFichierLog()
         Log.FermerFichierLog()
+
+        ' Un nom de fichier seul, sans dossier, s'ouvre dans le dossier courant.
+        Dim Courant = Environment.CurrentDirectory
+        Environment.CurrentDirectory = _Dossier
+        Try
+            Log.OuvrirFichierLog("nu.txt", False)
+            Log.EcrireFichierLog("nu")
+            Log.FermerFichierLog()
+        Finally
+            Environment.CurrentDirectory = Courant
+        End Try
+        Assert.Equal("nu", Fichier.LireTexte(Chemin("nu.txt"), Encoding.UTF8))
+
+        ' Rouvert sur un fichier existant sans BOM : le début du fichier reste intact.
+        File.WriteAllText(Chemin("sans-bom.txt"), "xyz")
+        Log.OuvrirFichierLog(Chemin("sans-bom.txt"), False)
+        Log.EcrireFichierLog("!")
+        Log.FermerFichierLog()
+        Assert.Equal("xyz!", File.ReadAllText(Chemin("sans-bom.txt")))
     End Sub
 
     <Fact>
@@ -450,6 +476,10 @@ Public Class FonctionsTests
         Fichier.EcrireTexte(Chemin("texte.txt"), "été", Encoding.GetEncoding(1252))
         Assert.Equal(6, New FileInfo(Chemin("texte.txt")).Length)
         Assert.Equal("un été", Fichier.LireTexte(Chemin("texte.txt"), Encoding.GetEncoding(1252)))
+        ' Un ajout en UTF-8 (avec BOM) n'écrit pas de second BOM au milieu du fichier.
+        Fichier.EcrireTexte(Chemin("utf8.txt"), "un ", Encoding.UTF8)
+        Fichier.EcrireTexte(Chemin("utf8.txt"), "été", Encoding.UTF8)
+        Assert.Equal(Encoding.UTF8.GetPreamble.Concat(Encoding.UTF8.GetBytes("un été")), File.ReadAllBytes(Chemin("utf8.txt")))
         Assert.Equal("", Fichier.LireTexte(Chemin("absent.txt"), Encoding.UTF8))
         ' Les caractères interdits du système sont retirés.
         Assert.Equal("dossiernom.txt", Fichier.ObtenirNomFichierValide("dossier/nom" & ChrW(0) & ".txt"))
@@ -515,7 +545,7 @@ Public Class FonctionsTests
 
             Form.Bounds = New Rectangle(Zone.X + 10, Zone.Y + 10, 300, 200)
             Fonctions.Ecran.FormVisible(Ecran, Form, True)
-            Assert.Equal(New Rectangle((Zone.Width - 300) \ 2, (Zone.Height - 200) \ 2, 300, 200), Form.Bounds)
+            Assert.Equal(New Rectangle(Zone.X + (Zone.Width - 300) \ 2, Zone.Y + (Zone.Height - 200) \ 2, 300, 200), Form.Bounds)
 
             Form.Bounds = New Rectangle(Zone.Right - 100, Zone.Bottom - 50, 300, 200)
             Fonctions.Ecran.FormInterieurEcran(Ecran, Form)

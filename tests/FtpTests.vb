@@ -153,6 +153,31 @@ Public Class FtpTests
         Assert.InRange(New FileInfo(RACINE & "/annule.bin.tmp").Length, 1L, 9999999L)
     End Sub
 
+    ''' <summary>
+    ''' FermerConnexion pendant le premier de deux téléchargements : le fichier local suivant
+    ''' n'est ni tronqué ni réécrit.
+    ''' </summary>
+    <Fact>
+    Public Sub FtpAnnulerTelechargement()
+        Dim Ftp = Connexion()
+        Dim Annulation As Task = Nothing
+        File.Copy(Local("gros.bin", 10000000), RACINE & "/gros.bin", True)
+        File.WriteAllText(RACINE & "/petit.txt", "nouveau")
+        File.WriteAllText(Local("petit.txt"), "ancien")
+        AddHandler Ftp.Progression, Sub(p)
+                                        If Annulation Is Nothing Then
+                                            Annulation = Task.Run(Sub() Ftp.FermerConnexion())
+                                            Thread.Sleep(300)
+                                        End If
+                                    End Sub
+        Ftp.AfficherProgression = True
+
+        Ftp.TelechargerFichiers({"/gros.bin", "/petit.txt"}, {Local("gros-retour.bin"), Local("petit.txt")})
+        Assert.True(Attendre(Function() Annulation IsNot Nothing))
+        Assert.True(Annulation.Wait(5000))
+        Assert.Equal("ancien", File.ReadAllText(Local("petit.txt")))
+    End Sub
+
     Private Shared Function Attendre(Condition As Func(Of Boolean)) As Boolean
         Return ConnexionTests.Attendre(Condition, 10000)
     End Function
@@ -164,6 +189,8 @@ Public Class FtpTests
     <InlineData("/data", "-rw-r--r--    1 1001     1001         5000 Dec 15 19:25 a.txt", "a.txt", 5000L, "/data/a.txt")>
     <InlineData("/data/", "a.txt", "a.txt", 0L, "/data/a.txt")>
     <InlineData("/", "-rw-r--r-- 1 u g taille Dec 15 19:25 b.txt", "b.txt", 0L, "/b.txt")>
+    <InlineData("/data", "-rw-r--r--    1 1001     1001         5000 Dec 15 19:25 mon  fichier.txt", "mon  fichier.txt", 5000L, "/data/mon  fichier.txt")>
+    <InlineData("/data", "mon fichier.txt", "mon fichier.txt", 0L, "/data/mon fichier.txt")>
     Public Sub FtpInfoFichierLigne(Repertoire As String, Ligne As String, Nom As String, Taille As Long, Complet As String)
         Dim Info As New FtpInfoFichier(Repertoire, Ligne)
         Assert.Equal(Nom, Info.NomFichier)

@@ -320,9 +320,10 @@ Namespace Fonctions
         Public Shared Function Tronquer(ByVal Valeur As Double, ByVal Decimale As Integer) As Double
             Dim Facteur As Double
             ' Example: 3.14159 with Decimale 2 gives 314.159, truncated to 314, then 3.14.
-            ' Truncation goes toward zero, so -2.567 with 1 gives -2.5.
+            ' Truncation goes toward zero, so -2.567 with 1 gives -2.5. The product is taken in
+            ' Decimal: in Double, 0.29 * 100 gives 28.999999999999996 and would truncate to 0.28.
             Facteur = Math.Pow(10, Decimale)
-            Return Math.Truncate(Valeur * Facteur) / Facteur
+            Return Math.Truncate(CDec(Valeur) * CDec(Facteur)) / CDec(Facteur)
         End Function
 
         ''' <summary>

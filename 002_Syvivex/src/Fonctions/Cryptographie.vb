@@ -167,7 +167,9 @@ Namespace Fonctions
             End If
 
             If Authentification.qop = "auth-int" Then
-                HA2 = Authentification.method & ":" & Authentification.uri & ":" & HA1
+                ' RFC 2617: HA2 = MD5(method:uri:MD5(entity-body)); the requests sent here carry
+                ' no body, so the body hash is that of the empty text.
+                HA2 = Authentification.method & ":" & Authentification.uri & ":" & CalculerHachageMD5("").ToLowerInvariant
             Else
                 HA2 = Authentification.method & ":" & Authentification.uri
             End If

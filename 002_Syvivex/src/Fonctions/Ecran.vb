@@ -28,8 +28,8 @@ Namespace Fonctions
 
             ' Centering uses the size left after clamping.
             If Centrer = True Then
-                Bounds.X = (Ecran.WorkingArea.Width - Bounds.Width) \ 2
-                Bounds.Y = (Ecran.WorkingArea.Height - Bounds.Height) \ 2
+                Bounds.X = Ecran.WorkingArea.X + (Ecran.WorkingArea.Width - Bounds.Width) \ 2
+                Bounds.Y = Ecran.WorkingArea.Y + (Ecran.WorkingArea.Height - Bounds.Height) \ 2
             End If
 
             frm.Bounds = Bounds

@@ -41,12 +41,16 @@ Public Class Fichier
             Dim RepertoirePath As String = System.IO.Path.GetDirectoryName(Fichier)
             ' A log path in a folder that does not exist yet gets its folder created before the
             ' file is opened.
-            If Not (System.IO.Directory.Exists(RepertoirePath)) Then System.IO.Directory.CreateDirectory(RepertoirePath)
+            ' A bare file name has an empty folder part: the current folder, nothing to create.
+            If RepertoirePath <> "" AndAlso Not (System.IO.Directory.Exists(RepertoirePath)) Then System.IO.Directory.CreateDirectory(RepertoirePath)
 
             ' On ouvre le fichier en écriture
             _fsFichierLog = New FileStream(Fichier, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             ' OpenOrCreate keeps the existing content. FileShare.ReadWrite lets other processes
-            ' open the same file for reading or writing while this log is open.
+            ' open the same file for reading or writing while this log is open. The writer is
+            ' built at the end of the file, so it writes its preamble (BOM) only into a new file
+            ' and not over the first bytes of an existing one.
+            _fsFichierLog.Seek(0, SeekOrigin.End)
             _swFichierLog = New StreamWriter(_fsFichierLog, System.Text.Encoding.UTF8)
             ' Each Write is flushed at once, so the stream holds everything written so far when
             ' EcrireFichierLog moves to its end.
@@ -150,17 +154,19 @@ Public Class Fichier
 
         Try
             ' OpenOrCreate followed by a seek to the end appends, creating the file if needed. Any
-            ' exception is caught and discarded, so the caller is not told whether the text was
+            ' exception is traced, not thrown, so the caller is not told whether the text was
             ' written.
             FileStream = New FileStream(Fichier, FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read)
-            StreamWriter = New StreamWriter(FileStream, Encodage)
 
-            ' On se place à la fin du fichier
+            ' On se place à la fin du fichier, avant de créer le writer : il n'écrit le préambule
+            ' (BOM) de l'encodage qu'au début du fichier
             FileStream.Seek(0, SeekOrigin.End)
+            StreamWriter = New StreamWriter(FileStream, Encodage)
 
             ' On ecrit le texte
             StreamWriter.Write(Texte)
         Catch ex As Exception
+            TraceApp.Ecrire(ex)
         Finally
             ' The writer is closed before the stream so its buffered text is written out first.
             If Not (StreamWriter Is Nothing) Then StreamWriter.Close()

@@ -61,13 +61,14 @@ Public Class FtpInfoFichier
             ' détermine la taille
             Long.TryParse(Parties(4), _Taille)
 
-            ' détermine le nom du fichier
-            _NomFichier = Parties(8)
+            ' détermine le nom du fichier : le reste de la ligne après le champ 7, espaces compris
+            _NomFichier = ReponseServeur.Split(New String() {" ", vbTab}, 9, StringSplitOptions.RemoveEmptyEntries)(8)
         Else
-            ' On a name-only listing line the first field is the name and Taille stays 0. A line
-            ' with more than 8 fields, as in a Unix "ls -l" listing, instead takes the size from
-            ' field 4 and the name from field 8. A size that cannot be parsed also leaves 0.
-            _NomFichier = Parties(0)
+            ' On a name-only listing line the whole line, spaces included, is the name and Taille
+            ' stays 0. A line with more than 8 fields, as in a Unix "ls -l" listing, instead takes
+            ' the size from field 4 and the name from field 8 to the end of the line. A size that
+            ' cannot be parsed also leaves 0.
+            _NomFichier = ReponseServeur.Trim()
         End If
 
         ' détermine le répertoire qui se termine toujours par un /

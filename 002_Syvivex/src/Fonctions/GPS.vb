@@ -97,10 +97,12 @@ Public Class GPS
             Dim PositionDebut As Integer
 
             ' A leading sign stays in the first field and is parsed with it, so the S/W test is
-            ' skipped. PositionDebut shifts the decimal-point threshold by one character for that
+            ' skipped; a "-" makes the whole value negative, degrees taken without their sign
+            ' below. PositionDebut shifts the decimal-point threshold by one character for that
             ' sign.
             If Coordonnees(0) = "+"c OrElse Coordonnees(0) = "-"c Then
                 PositionDebut = 1
+                IsNegatif = (Coordonnees(0) = "-"c)
             Else
                 PositionDebut = 0
 
@@ -135,8 +137,9 @@ Public Class GPS
                     Double.TryParse(SeparationChaine(2), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Seconde)
             End Select
 
-            ' Example: "45°30'36\"N" gives 45 + 30/60 + 36/3600 = 45.51.
-            Valeur = Degre + (Minute / 60) + (Seconde / 3600)
+            ' Example: "45°30'36\"N" gives 45 + 30/60 + 36/3600 = 45.51, and "-45 30.6" gives
+            ' -45.51.
+            Valeur = Math.Abs(Degre) + (Minute / 60) + (Seconde / 3600)
 
             If IsNegatif Then
                 Valeur = -Valeur
@@ -210,7 +213,8 @@ Public Class GPS
         Dim Lat2rad As Double = ConvertirEnRadian(Coordonnee2.Latitude)
         Dim Lon1Lon2rad As Double = ConvertirEnRadian(Coordonnee2.Longitude - Coordonnee1.Longitude)
 
-        Return RAYON_SEMI_MAJOR * Math.Acos(Math.Sin(Lat1rad) * Math.Sin(Lat2rad) + Math.Cos(Lat1rad) * Math.Cos(Lat2rad) * Math.Cos(Lon1Lon2rad))
+        ' Rounding can push the cosine just above 1 for identical points, so it is capped at 1.
+        Return RAYON_SEMI_MAJOR * Math.Acos(Math.Min(1.0, Math.Sin(Lat1rad) * Math.Sin(Lat2rad) + Math.Cos(Lat1rad) * Math.Cos(Lat2rad) * Math.Cos(Lon1Lon2rad)))
     End Function
 
 

@@ -162,9 +162,9 @@ Public Class Image
 
     Public Shared Function ConvertirBitmap(Octets() As Byte) As Drawing.Bitmap
         If Octets.Length <> 0 Then
-            Using Stream As New MemoryStream(Octets)
-                Return New Drawing.Bitmap(Stream)
-            End Using
+            ' GDI+ reads the stream for the whole life of the Bitmap, so it is not disposed here;
+            ' a MemoryStream holds no unmanaged resource.
+            Return New Drawing.Bitmap(New MemoryStream(Octets))
         End If
 
         Return Nothing
