@@ -511,12 +511,17 @@ Public Class FTP
 
                     CurrentStatus = ExecuterCommande(ftpRequest)
                     ReponseServeur.AppendLine("[" & CurrentStatus & "] Rename > " & NomFichier)
+                Else
+                    ' Annulé : les fichiers suivants ne sont pas envoyés
+                    Exit For
                 End If
             Next
 
         Catch ex As Threading.ThreadAbortException
-            ' Thread arrété via fermerConnexion, on laisse faire
+            ' Thread arrété via fermerConnexion, on laisse faire ; l'abort est relancé après ce
+            ' Catch, donc ConnexionEnCours est remis à False ici
             _AnnulerTransfert = True
+            _ConnexionEnCours = False
         Catch ex As Exception
             ' Erreur
             TraceApp.Ecrire(ex)
@@ -664,10 +669,16 @@ Public Class FTP
                 FileStream.Close()
                 StreamSource.Close()
                 ftpResponse.Close()
+
+                ' Annulé : les fichiers suivants ne sont pas téléchargés, leur destination locale
+                ' reste intacte
+                If _AnnulerTransfert Then Exit For
             Next
         Catch ex As Threading.ThreadAbortException
-            ' Thread arrété via fermerConnexion, on laisse faire
+            ' Thread arrété via fermerConnexion, on laisse faire ; l'abort est relancé après ce
+            ' Catch, donc ConnexionEnCours est remis à False ici
             _AnnulerTransfert = True
+            _ConnexionEnCours = False
         Catch ex As Exception
             ' Erreur
             TraceApp.Ecrire(ex)
@@ -696,7 +707,7 @@ Public Class FTP
 
         ' A directory listing of _RepertoireDistant. Success reports the server status and an
         ' empty message; any failure reports -1 with the exception text. The result is always
-        ' raised, whatever the cancel flag.
+        ' raised, whatever the cancel flag, unless FermerConnexion aborts the thread.
         Try
             ' Créer la connexion
             ftpRequest = CreerConnexion(_RepertoireDistant)
@@ -713,6 +724,9 @@ Public Class FTP
 
             ' On ferme la connexion
             ftpResponse.Close()
+        Catch ex As Threading.ThreadAbortException
+            ' Thread arrêté via FermerConnexion : l'abort est relancé après ce Catch
+            _ConnexionEnCours = False
         Catch ex As Exception
             TraceApp.Ecrire(ex)
             CurrentStatus = -1
