@@ -109,7 +109,7 @@ Public Class ConnexionTests
 
     ''' <summary>
     ''' Sans serveur : nouvel essai toutes les 2 s jusqu'au serveur, ou abandon après
-    ''' NombreEssaisMax + 1 essais.
+    ''' NombreEssaisMax essais.
     ''' </summary>
     <Fact>
     Public Sub TcpClientEssais()
@@ -194,6 +194,35 @@ Public Class ConnexionTests
             Using C As New Sockets.TcpClient("127.0.0.1", 31011)
                 Assert.True(Attendre(Function() Connectes = 2))
             End Using
+        Finally
+            Serveur.Arreter()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Un gestionnaire de DonneesRecues qui ferme son client, ou arrête le serveur, ne fait pas
+    ''' tomber le processus (la lecture n'est pas relancée sur le flux fermé) ; le serveur sert encore.
+    ''' </summary>
+    <Fact>
+    Public Sub TcpListenerFermetureDansGestionnaire()
+        Dim Serveur As New TcpListener
+        Dim Arret As Boolean, Deconnectes As Integer
+        AddHandler Serveur.DonneesRecues, Sub(s, e)
+                                              If Arret Then Serveur.Arreter() Else Serveur.FermerClient(e.IpDistanteEndPoint)
+                                          End Sub
+        AddHandler Serveur.ClientDeconnecte, Sub(s, e) Interlocked.Increment(Deconnectes)
+        Try
+            For Each Arret In {False, False, True, True}
+                If Not Serveur.Demarre Then Serveur.Demarrer(Point(31012))
+                Using A As New Sockets.TcpClient("127.0.0.1", 31012)
+                    A.GetStream().Write({1}, 0, 1)
+                    Assert.Equal("", Lire(A.GetStream(), 1))
+                End Using
+                ' Arreter finit après la fermeture du client.
+                Assert.True(Attendre(Function() Serveur.Demarre <> Arret))
+            Next
+            Thread.Sleep(500)
+            Assert.Equal(2, Deconnectes)
         Finally
             Serveur.Arreter()
         End Try

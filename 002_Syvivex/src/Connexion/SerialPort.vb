@@ -273,6 +273,10 @@ Public Class SerialPort
 
         Catch ex As Exception
             TraceApp.Ecrire(ex)
+            ' La lecture ne peut être relancée : la connexion est fermée, comme après une erreur de
+            ' lecture (signal de fin de réception donné d'abord).
+            _SignalReception.Set()
+            If Not _FermetureEnCours Then FermerConnexion()
         End Try
     End Sub
 

@@ -186,6 +186,9 @@ Public Class TcpClient
 
     Public Sub OuvrirConnexion(ByVal IpDistanteEndPoint As IPEndPoint, Optional ByVal NombreEssaisMax As Integer = 0)
         Try
+            ' A connection established or in progress is closed first, so its client and its read
+            ' are not left behind the new one.
+            If _Connexion <> TcpClient.EnumConnexion.Deconnecte Then FermerConnexion()
             _IpDistanteEndPoint = IpDistanteEndPoint
             _NombreEssaisMax = NombreEssaisMax
             _NombreEssais = 0
@@ -260,7 +263,7 @@ Public Class TcpClient
                     End If
                 End If
             End Try
-        Loop Until Connecte OrElse _FermetureEnCours OrElse (_NombreEssaisMax > 0 AndAlso _NombreEssais > _NombreEssaisMax)
+        Loop Until Connecte OrElse _FermetureEnCours OrElse (_NombreEssaisMax > 0 AndAlso _NombreEssais >= _NombreEssaisMax)
 
         _SignalConnexion.Set()
 

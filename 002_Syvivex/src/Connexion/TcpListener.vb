@@ -162,11 +162,13 @@ Namespace Connexion
 
         ''' <summary>
         ''' The listener is not started here; AccepterNouvelleConnexion starts it. On any failure
-        ''' the state is reset by Arreter and the exception is rethrown.
+        ''' the state is reset by Arreter and the exception is rethrown. A server already started is
+        ''' stopped first (Arreter), so its listener is released.
         ''' </summary>
         Public Sub Demarrer(ByVal IpLocaleEndPoint As IPEndPoint)
             Try
                 SyncLock mSyncObjet
+                    If mDemarre Then Arreter()
                     mTcpListener = New System.Net.Sockets.TcpListener(IpLocaleEndPoint)
                     mDemarre = True
                     LogInfo(TraceLevel.Info, "Démarré")
