@@ -264,6 +264,27 @@ Public Class ChronometreTests
     End Sub
 
     ''' <summary>
+    ''' Passage précédé d'une autre trame dans le même buffer (le même passage en 19200 et FFM, la
+    ''' réponse sans passage en RFID) : son checksum part de son propre début.
+    ''' </summary>
+    <Theory>
+    <InlineData(2, "<B03 000123 10:20:30.456 ")>
+    <InlineData(3, "<B0360540108271075000606425B0")>
+    <InlineData(7, "3C-01-00-7B-0A-14-1E-2D-06-28-14-00-00-7B-3E")>
+    Public Sub PassageApresAutreTrame(ByVal Protocole As Integer, ByVal Trame As String)
+        Using b As New Banc(CType(Protocole, Systeme.EnumProtocole), Sub(c) c.AcquittementAutomatique = True)
+            If Protocole = 7 Then
+                b.Reponse = Function(o) If(BitConverter.ToString(o) = "1B-12-31-13-2B", Octets("AE-43-F3-FF-" & Trame), Nothing)
+            Else
+                Dim o As Byte() = If(Protocole = 3, Enc.GetBytes(Trame & Enc.GetBytes(Trame).Skip(1).Sum(Function(x) CInt(x)).ToString("X4") & ">" & vbCrLf), TrameSyvivex(Trame))
+                b.Envoyer(o.Concat(o).ToArray)
+            End If
+            Assert.True(Attendre(Function() b.NombrePassages >= If(Protocole = 7, 1, 2)))
+            Assert.Equal(123, b.Passages(b.NombrePassages - 1).Transpondeur)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' RFID : un checksum faux n'est pas levé ; l'appareil sans passage répond AE 43 F3 FF et le
     ''' programme interroge encore.
     ''' </summary>
@@ -437,14 +458,16 @@ Public Class ChronometreTests
 
     ''' <summary>
     ''' Mise à jour par le réseau avec le stand-in : module à 115200, paquets de 1 Ko (progression),
-    ''' module à 19200, fin avec succès ; annulée à la première progression, fin en échec.
+    ''' module à 19200, fin avec succès ; annulée à la première progression, fin en échec ; au-delà
+    ''' de 255 paquets, leur numéro repart de 0.
     ''' </summary>
     <Theory>
-    <InlineData(False)>
-    <InlineData(True)>
-    Public Sub MiseAJourFirmware(ByVal Annuler As Boolean)
+    <InlineData(False, 2500)>
+    <InlineData(True, 2500)>
+    <InlineData(False, 300 * 1024)>
+    Public Sub MiseAJourFirmware(ByVal Annuler As Boolean, ByVal Taille As Integer)
         Dim Fichier As String = Path.Combine(Path.GetTempPath, "chrono-fw-" & Guid.NewGuid.ToString("N") & ".bin")
-        File.WriteAllBytes(Fichier, Enumerable.Range(0, 2500).Select(Function(i) CByte(i Mod 251)).ToArray)
+        File.WriteAllBytes(Fichier, Enumerable.Range(0, Taille).Select(Function(i) CByte(i Mod 251)).ToArray)
         Dim Progressions As New List(Of Integer)
         Dim Fin As EventArgsMiseAJourTerminee = Nothing
         Dim Chrono As New Systeme
@@ -458,7 +481,7 @@ Public Class ChronometreTests
             Chrono.MiseAJourFirmware(Fichier)
             Assert.True(Attendre(Function() Fin IsNot Nothing, 40000))
             Assert.Equal(Not Annuler, Fin.Succes)
-            Assert.Equal(If(Annuler, {41}, {41, 82, 100}), Progressions.ToArray)
+            If Taille = 2500 Then Assert.Equal(If(Annuler, {41}, {41, 82, 100}), Progressions.ToArray) Else Assert.Equal(300, Progressions.Count)
         Finally
             Chrono.FermerConnexion()
             File.Delete(Fichier)

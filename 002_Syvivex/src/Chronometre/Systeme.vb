@@ -1511,7 +1511,7 @@ Public Class Systeme
 
                 _Passage.Canal = 0
                 _Passage.Batterie = Flag And 128
-                If _Passage.Batterie = 1 Then
+                If _Passage.Batterie = 128 Then
                     _Passage.Batterie = 25
                 Else
                     _Passage.Batterie = 100
@@ -2048,7 +2048,7 @@ Public Class Systeme
                 _swPassageRecu.Write(Texte)
 
                 If _AutoFlushPassageRecu Then
-                    _fsPassageRecu.Flush()
+                    _swPassageRecu.Flush()
                 End If
             End If
         Catch ex As Exception
@@ -2581,12 +2581,12 @@ Public Class Systeme
                 Array.Clear(Buffer, 0, Buffer.Length)
 
                 NumeroPaquet = NumeroPaquet + 1
-                ' The packet number and its complement move together, so they always add up to
-                ' 255.
+                ' The packet number and its complement move together and wrap after 255, so they
+                ' always add up to 255.
                 NumeroPaquetInverse = NumeroPaquetInverse - 1
                 Buffer(0) = CODE_ASCII_STX
-                Buffer(1) = CType(NumeroPaquet, Byte)
-                Buffer(2) = CType(NumeroPaquetInverse, Byte)
+                Buffer(1) = CType(NumeroPaquet And 255, Byte)
+                Buffer(2) = CType(NumeroPaquetInverse And 255, Byte)
 
                 'Lire le fichier
                 k = Fichier.Read(Buffer, 3, Buffer.Length - 3 - 2)
@@ -2883,13 +2883,13 @@ Public Class Systeme
                     Integer.TryParse(_Encodage.GetString(Octets, IndexFin - 5, 3), Checksum2)
 
                 Case EnumProtocole.Syvivex9600, EnumProtocole.Syvivex19200
-                    For i = 1 To IndexFin - 7
+                    For i = IndexDebut + 1 To IndexFin - 7
                         Checksum = Checksum + Octets(i)
                     Next
 
                     Integer.TryParse(_Encodage.GetString(Octets, IndexFin - 6, 4), Checksum2)
                 Case EnumProtocole.SyvivexFFM
-                    For i = 1 To IndexFin - 7
+                    For i = IndexDebut + 1 To IndexFin - 7
                         Checksum = Checksum + Octets(i)
                     Next
 
@@ -2897,8 +2897,8 @@ Public Class Systeme
                     Integer.TryParse(_Encodage.GetString(Octets, IndexFin - 6, 4), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Checksum2)
 
                 Case EnumProtocole.SyvivexDistantRFID19200
-                    Checksum = Octets(2) * 256 + Octets(3)
-                    Checksum2 = Octets(12) * 256 + Octets(13)
+                    Checksum = Octets(IndexDebut + 2) * 256 + Octets(IndexDebut + 3)
+                    Checksum2 = Octets(IndexDebut + 12) * 256 + Octets(IndexDebut + 13)
             End Select
 
 
@@ -3178,7 +3178,7 @@ Public Class Systeme
                     IndexDebutEtat = -1
 
                     'DEBUT MESSAGE : TN, AN, "T " (CP520) ou ID
-                ElseIf IndexDebut = -1 AndAlso i >= 1 Then
+                ElseIf IndexDebut = -1 AndAlso i >= 1 AndAlso Not (Octets(i - 1) = 73 AndAlso Octets(i) = 68) Then
                     ' A start is looked for only while no passage is open, so the first start
                     ' before the terminator wins.
                     If (Octets(i - 1) = 84 AndAlso _
