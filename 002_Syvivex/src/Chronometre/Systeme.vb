@@ -3136,7 +3136,7 @@ Public Class Systeme
 
     Private Function DonneesRecuesTagHeuer(ByVal Octets As Byte()) As Integer
         Dim i, IndexDebut, IndexFin As Integer
-        Dim IndexDebutEtat As Integer
+        Dim IndexDebutEtat As Integer = -1
         Dim _Passage As EventArgsPassage
         Dim Trame As String
 
