@@ -168,6 +168,9 @@ Public Class ChronometreTests
             Assert.Contains("<PortDistant>2027</PortDistant>", File.ReadAllText(Fichier))
             Assert.Equal(Systeme.EnumConnexion.Connecte, Main.Chronometre.Connexion)
             Assert.Equal("127.0.0.1:2027 (" & CameraRecorder.My.Resources.lang.Connecte & ")", Main.tsslChronometreValeur.Text)
+            ' Annuler : la connexion fermée à l'ouverture du dialogue est rouverte.
+            Repondre(Main.tsmiConnexionSystemeChronometrage, Sub(f) DirectCast(f, CameraRecorder.FormChronometre).btAnnuler.PerformClick())
+            Assert.True(Attendre(Function() Main.Chronometre.Connexion = Systeme.EnumConnexion.Connecte))
         Finally
             Main.Chronometre.FermerConnexion()
             Main.Chronometre.FermerFichierDonneesRecues()

@@ -448,8 +448,9 @@ Partial Public Class FormMain
     Dim Form As New FormChronometre
     If Form.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
       EcrireParametres()
-      OuvrirConnexionChronometre()
     End If
+    ' Cancel reopens the connection closed above, with the settings unchanged.
+    OuvrirConnexionChronometre()
 
     Form.Close()
     Form.Dispose()
