@@ -97,6 +97,7 @@ Public Class FonctionsTests
         Dim MilieuLoxo = GPS.PointMilieuLoxodromique(A, New LatLon(10, 10))
         Assert.Equal(5.0, MilieuLoxo.Latitude, 6)
         Assert.Equal(4.980876, MilieuLoxo.Longitude, 5)
+        Assert.Equal(179.882851, GPS.PointMilieuLoxodromique(New LatLon(10, 170), New LatLon(20, -170)).Longitude, 5)
 
         Dim Est = GPS.PointDestination(A, 111319.49, 90)
         Assert.Equal(0.0, Est.Latitude, 6)

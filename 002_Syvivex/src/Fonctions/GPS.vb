@@ -347,9 +347,14 @@ Public Class GPS
 
         Dim DeltaLonrad As Double = ConvertirEnRadian(Coordonnee2.Longitude - Coordonnee1.Longitude)
 
-        If Math.Abs(DeltaLonrad) > Math.PI Then
+        ' A route across the anti-meridian moves the first longitude by a whole turn toward the
+        ' second, and the difference is taken again.
+        If DeltaLonrad > Math.PI Then
             Lon1rad += 2 * Math.PI
+        ElseIf DeltaLonrad < -Math.PI Then
+            Lon1rad -= 2 * Math.PI
         End If
+        DeltaLonrad = Lon2rad - Lon1rad
 
         Dim Lat3rad As Double = (Lat1rad + Lat2rad) / 2
         Dim Lon3rad As Double
