@@ -215,8 +215,9 @@ Public Class ControlesSaisieTests
             Dim Affiche As String = b.Text
             b.Text = Affiche
             Assert.Equal(Affiche, b.Text)
+            Touche(b, Keys.Control Or Keys.C)
+            Assert.Equal(Affiche, Clipboard.GetText())
             b.RemiseZero()
-            Clipboard.SetText(Affiche)
             Touche(b, Keys.Control Or Keys.V)
             Assert.Equal(Affiche, b.Text)
             ' Sans octet, le collage est refusé.

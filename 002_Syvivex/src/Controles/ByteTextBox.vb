@@ -410,9 +410,9 @@ Public Class ByteTextBox
                 e.Handled = True
                 e.SuppressKeyPress = True
             Else
-                ' Hex digit keys go on to OnKeyPress. Every other key is suppressed so the base
-                ' TextBox never changes the text.
-                If ((e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) _
+                ' Hex digit keys go on to OnKeyPress. Every other key, Ctrl+C among them, is
+                ' suppressed so the base TextBox never changes the text or the copy above.
+                If Not e.Control AndAlso ((e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) _
                 OrElse (e.KeyCode >= Keys.NumPad0 AndAlso e.KeyCode <= Keys.NumPad9) _
                 OrElse (e.KeyCode >= Keys.A AndAlso e.KeyCode <= Keys.F)) Then
                     e.Handled = False
