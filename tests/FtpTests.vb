@@ -42,6 +42,22 @@ Public Class FtpTests
         Return Resultat
     End Function
 
+    ''' <summary>
+    ''' À la première progression, FermerConnexion est lancé à part ; la fonction rendue donne
+    ''' sa tâche (Nothing avant).
+    ''' </summary>
+    Private Shared Function FermerALaPremiereProgression(Ftp As FTP) As Func(Of Task)
+        Dim Annulation As Task = Nothing
+        AddHandler Ftp.Progression, Sub(p)
+                                        If Annulation Is Nothing Then
+                                            Annulation = Task.Run(Sub() Ftp.FermerConnexion())
+                                            Thread.Sleep(300)
+                                        End If
+                                    End Sub
+        Ftp.AfficherProgression = True
+        Return Function() Annulation
+    End Function
+
     Private Function Local(Nom As String, Optional Taille As Integer = 0, Optional Graine As Integer = 1) As String
         Dim Fichier = Path.Combine(_Local, Nom)
         If Taille > 0 Then
@@ -132,20 +148,13 @@ Public Class FtpTests
     <Fact>
     Public Sub FtpAnnulerEnvoi()
         Dim Ftp = Connexion()
-        Dim Resultats As Integer, Annulation As Task = Nothing
+        Dim Resultats As Integer, Annulation = FermerALaPremiereProgression(Ftp)
         File.Delete(RACINE & "/annule.bin")
         AddHandler Ftp.ResultatCommande, Sub(c, r) Resultats += 1
-        AddHandler Ftp.Progression, Sub(p)
-                                        If Annulation Is Nothing Then
-                                            Annulation = Task.Run(Sub() Ftp.FermerConnexion())
-                                            Thread.Sleep(300)
-                                        End If
-                                    End Sub
-        Ftp.AfficherProgression = True
 
         Ftp.EnvoyerFichiers(Local("gros.bin", 10000000), "/annule.bin")
-        Assert.True(Attendre(Function() Annulation IsNot Nothing))
-        Assert.True(Annulation.Wait(5000))
+        Assert.True(Attendre(Function() Annulation() IsNot Nothing))
+        Assert.True(Annulation().Wait(5000))
         Thread.Sleep(300)
         Assert.Equal(0, Resultats)
         Assert.False(Ftp.ConnexionEnCours)
@@ -160,21 +169,14 @@ Public Class FtpTests
     <Fact>
     Public Sub FtpAnnulerTelechargement()
         Dim Ftp = Connexion()
-        Dim Annulation As Task = Nothing
+        Dim Annulation = FermerALaPremiereProgression(Ftp)
         File.Copy(Local("gros.bin", 10000000), RACINE & "/gros.bin", True)
         File.WriteAllText(RACINE & "/petit.txt", "nouveau")
         File.WriteAllText(Local("petit.txt"), "ancien")
-        AddHandler Ftp.Progression, Sub(p)
-                                        If Annulation Is Nothing Then
-                                            Annulation = Task.Run(Sub() Ftp.FermerConnexion())
-                                            Thread.Sleep(300)
-                                        End If
-                                    End Sub
-        Ftp.AfficherProgression = True
 
         Ftp.TelechargerFichiers({"/gros.bin", "/petit.txt"}, {Local("gros-retour.bin"), Local("petit.txt")})
-        Assert.True(Attendre(Function() Annulation IsNot Nothing))
-        Assert.True(Annulation.Wait(5000))
+        Assert.True(Attendre(Function() Annulation() IsNot Nothing))
+        Assert.True(Annulation().Wait(5000))
         Assert.Equal("ancien", File.ReadAllText(Local("petit.txt")))
     End Sub
 
