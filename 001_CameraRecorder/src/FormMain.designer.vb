@@ -950,7 +950,7 @@ Partial Class FormMain
         '
         Me.tbIndexImage.BackColor = System.Drawing.SystemColors.Control
         Me.tbIndexImage.Dock = System.Windows.Forms.DockStyle.Bottom
-        Me.tbIndexImage.LargeChange = OFFSET_X
+        Me.tbIndexImage.LargeChange = 10
         Me.tbIndexImage.Location = New System.Drawing.Point(0, 48)
         Me.tbIndexImage.Name = "tbIndexImage"
         Me.tbIndexImage.Size = New System.Drawing.Size(778, 45)
