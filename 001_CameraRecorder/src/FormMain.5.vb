@@ -596,7 +596,7 @@ Partial Public Class FormMain
 
 #End Region
 
-    Private Sub ToolStripButton1_Click(sender As Object, e As EventArgs) Handles ToolStripButton1.Click
+    Private Sub tsbSimulerPhotocellule_Click(sender As Object, e As EventArgs) Handles tsbSimulerPhotocellule.Click
         Dim f As New EventArgsPassage
         f.Canal = 1
         f.DateHeurePhotocellule = Date.Now

@@ -81,7 +81,7 @@ Partial Class FormMain
         Me.tslLicenceAccordee = New System.Windows.Forms.ToolStripLabel()
         Me.tssSeparateur4 = New System.Windows.Forms.ToolStripSeparator()
         Me.tsbFigerDefilementGrille = New System.Windows.Forms.ToolStripButton()
-        Me.ToolStripButton1 = New System.Windows.Forms.ToolStripButton()
+        Me.tsbSimulerPhotocellule = New System.Windows.Forms.ToolStripButton()
         Me.ssMenu = New System.Windows.Forms.StatusStrip()
         Me.tsslCamera = New System.Windows.Forms.ToolStripStatusLabel()
         Me.tsslCameraValeur = New System.Windows.Forms.ToolStripStatusLabel()
@@ -522,7 +522,7 @@ Partial Class FormMain
         Me.tsMenu.BackColor = System.Drawing.SystemColors.Control
         Me.tsMenu.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden
         Me.tsMenu.ImageScalingSize = New System.Drawing.Size(24, 24)
-        Me.tsMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsbDirect, Me.tssSeparateur1, Me.tsbEnregistrer, Me.tsbEnregistrerSiPassage, Me.tssSeparateur2, Me.tsbSignet, Me.tsbSignetImage, Me.tsbSignetSupprimer, Me.tssSeparateur3, Me.tsddbZoom, Me.tstZoom, Me.tsbZoomAvant, Me.tsbZoomArriere, Me.tslLicence, Me.tslLicenceAccordee, Me.tssSeparateur4, Me.tsbFigerDefilementGrille, Me.ToolStripButton1})
+        Me.tsMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsbDirect, Me.tssSeparateur1, Me.tsbEnregistrer, Me.tsbEnregistrerSiPassage, Me.tssSeparateur2, Me.tsbSignet, Me.tsbSignetImage, Me.tsbSignetSupprimer, Me.tssSeparateur3, Me.tsddbZoom, Me.tstZoom, Me.tsbZoomAvant, Me.tsbZoomArriere, Me.tslLicence, Me.tslLicenceAccordee, Me.tssSeparateur4, Me.tsbFigerDefilementGrille, Me.tsbSimulerPhotocellule})
         Me.tsMenu.Location = New System.Drawing.Point(0, 24)
         Me.tsMenu.Name = "tsMenu"
         Me.tsMenu.Size = New System.Drawing.Size(1142, 31)
@@ -665,14 +665,14 @@ Partial Class FormMain
         Me.tsbFigerDefilementGrille.Size = New System.Drawing.Size(28, 28)
         Me.tsbFigerDefilementGrille.Text = "tsbFigerDefilementGrille"
         '
-        'ToolStripButton1
+        'tsbSimulerPhotocellule
         '
-        Me.ToolStripButton1.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.ToolStripButton1.Image = CType(resources.GetObject("ToolStripButton1.Image"), System.Drawing.Image)
-        Me.ToolStripButton1.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.ToolStripButton1.Name = "ToolStripButton1"
-        Me.ToolStripButton1.Size = New System.Drawing.Size(28, 28)
-        Me.ToolStripButton1.Text = "ToolStripButton1"
+        Me.tsbSimulerPhotocellule.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.tsbSimulerPhotocellule.Image = CType(resources.GetObject("tsbSimulerPhotocellule.Image"), System.Drawing.Image)
+        Me.tsbSimulerPhotocellule.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.tsbSimulerPhotocellule.Name = "tsbSimulerPhotocellule"
+        Me.tsbSimulerPhotocellule.Size = New System.Drawing.Size(28, 28)
+        Me.tsbSimulerPhotocellule.Text = "ToolStripButton1"
         '
         'ssMenu
         '

@@ -135,7 +135,7 @@ Partial Public Class FormMain
     Friend WithEvents tssAffichageSeparateur2 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents tsmiFigerDefilementGrille As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tssSeparateur4 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbSimulerPhotocellule As System.Windows.Forms.ToolStripButton
 
 #End Region
 
