@@ -678,7 +678,7 @@ Partial Public Class FormMain
         Chronometre.TempsTranspondeursManques(Syvivex.Chronometre.Systeme.EnumCanalSyvivex.STA) = Me.Parametres.DifferenceSTA
         Chronometre.TempsTranspondeursManques(Syvivex.Chronometre.Systeme.EnumCanalSyvivex.BOX) = Me.Parametres.DifferenceBOX
         ' Every transponder type after BOX, up to 17 inclusive, shares the DifferenceBXX delay.
-        For IndexType As Integer = Syvivex.Chronometre.Systeme.EnumCanalSyvivex.BOX + 1 To 17
+        For IndexType As Integer = Syvivex.Chronometre.Systeme.EnumCanalSyvivex.BOX + 1 To Syvivex.Chronometre.Systeme.EnumCanalSyvivex.B16
             Chronometre.TempsTranspondeursManques(IndexType) = Me.Parametres.DifferenceBXX
         Next
         Chronometre.DetecterTranspondeursManques = Me.Parametres.EnregistrementSiTranspondeurManque

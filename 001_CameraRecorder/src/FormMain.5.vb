@@ -475,7 +475,7 @@ Partial Public Class FormMain
         If Logo IsNot Nothing Then
             ' The target logo width shrinks as zoom grows: at Zoom 100, 20000 / 100 gives 200
             ' pixels.
-            Dim TailleLogo As New Size(CInt(20000 / pbImage.Zoom), 9999)
+            Dim TailleLogo As New Size(CInt(LARGEUR_LOGO * 100 / pbImage.Zoom), 9999)
             _Logo = Image.Redimensionner(Logo, TailleLogo, True, InterpolationMode.Default)
             Logo.Dispose()
             pbImage.Invalidate()
@@ -511,7 +511,7 @@ Partial Public Class FormMain
             BrushTexte = New SolidBrush(Color.White)
 
             ' At Zoom 100 the font is 1600 / 100 = 16 pixels.
-            FontDate = New Font(FontFamily.GenericMonospace, CSng(1600 / pbImage.Zoom), FontStyle.Bold, GraphicsUnit.Pixel)
+            FontDate = New Font(FontFamily.GenericMonospace, CSng(TAILLE_TEXTE * 100 / pbImage.Zoom), FontStyle.Bold, GraphicsUnit.Pixel)
             SizeF = g.MeasureString(DateHeure, FontDate)
 
             If _Logo IsNot Nothing Then
