@@ -1,5 +1,5 @@
 ' Stand-in for the IP camera of CameraRecorder (Camera.vb): the camera itself is not here.
-' Written from what Camera.vb, FormCamera.vb, FormCameraControle.vb and FormMain.4.vb send and
+' Written from what Camera.vb, FormCamera.vb, FormCameraControle.vb and FormMain.Evenements.vb send and
 ' parse, nothing else. Bound to 127.0.0.1 only.
 '   HTTP  127.0.0.1:80  : param.cgi (MAC address, resolutions), mjpg/video.cgi (MJPEG stream of
 '                         JPEG frames drawn here), com/ptz.cgi, opticssetup.cgi and
