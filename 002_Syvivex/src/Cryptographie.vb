@@ -5,7 +5,6 @@ Public Class Cryptographie
     Dim OctetsCrypt As Byte()
     Dim CS As Security.Cryptography.CryptoStream = Nothing
     Dim MS As IO.MemoryStream = Nothing
-    Dim sw As IO.StreamWriter = Nothing
     Dim Rijndael As Security.Cryptography.RijndaelManaged = Nothing
 
     Try

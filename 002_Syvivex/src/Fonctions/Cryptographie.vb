@@ -17,7 +17,6 @@ Namespace Fonctions
         Public Shared Function CryptageRijndael(ByVal Octets As Byte(), ByVal Cle As Byte(), ByVal IV As Byte()) As Byte()
             Dim MemoryStream As MemoryStream = Nothing
             Dim CryptoStream As CryptoStream = Nothing
-            Dim StreamWriter As StreamWriter = Nothing
             Dim Rijndael As RijndaelManaged = Nothing
 
             Try
