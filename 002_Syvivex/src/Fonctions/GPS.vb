@@ -199,9 +199,9 @@ Public Class GPS
         Dim Lat2rad As Double = ConvertirEnRadian(Coordonnee2.Latitude)
         Dim DeltaLat As Double = ConvertirEnRadian(Coordonnee2.Latitude - Coordonnee1.Latitude) / 2
         Dim DeltaLon As Double = ConvertirEnRadian(Coordonnee2.Longitude - Coordonnee1.Longitude) / 2
-        Dim hay As Double = Math.Sin(DeltaLat) * Math.Sin(DeltaLat) + Math.Cos(Lat1rad) * Math.Cos(Lat2rad) * Math.Sin(DeltaLon) * Math.Sin(DeltaLon)
+        Dim Haversine As Double = Math.Sin(DeltaLat) * Math.Sin(DeltaLat) + Math.Cos(Lat1rad) * Math.Cos(Lat2rad) * Math.Sin(DeltaLon) * Math.Sin(DeltaLon)
 
-        Return RAYON_SEMI_MAJOR * 2 * Math.Atan2(Math.Sqrt(hay), Math.Sqrt(1 - hay))
+        Return RAYON_SEMI_MAJOR * 2 * Math.Atan2(Math.Sqrt(Haversine), Math.Sqrt(1 - Haversine))
     End Function
 
 
@@ -316,8 +316,8 @@ Public Class GPS
         Dim CosLat2rad As Double = Math.Cos(Lat2rad)
         Dim SinLon2rad As Double = Math.Sin(Lon2rad)
         Dim CosLon2rad As Double = Math.Cos(Lon2rad)
-        Dim sintC1 As Double
-        Dim sintC2 As Double
+        Dim Facteur1 As Double
+        Dim Facteur2 As Double
         Dim I As Double
         Dim J As Double
         Dim K As Double
@@ -325,11 +325,11 @@ Public Class GPS
         ' Angular distance in radians; it divides by the same radius DistanceHaversine multiplies
         ' by.
         DeltaRad = DistanceHaversine(Coordonnee1, Coordonnee2) / RAYON_SEMI_MAJOR
-        sintC1 = Math.Sin((1 - Fraction) * DeltaRad) / Math.Sin(DeltaRad)
-        sintC2 = Math.Sin(Fraction * DeltaRad) / Math.Sin(DeltaRad)
-        I = (sintC1 * CosLat1rad * CosLon1rad) + (sintC2 * CosLat2rad * CosLon2rad)
-        J = (sintC1 * CosLat1rad * SinLon1rad) + (sintC2 * CosLat2rad * SinLon2rad)
-        K = (sintC1 * SinLat1rad) + (sintC2 * SinLat2rad)
+        Facteur1 = Math.Sin((1 - Fraction) * DeltaRad) / Math.Sin(DeltaRad)
+        Facteur2 = Math.Sin(Fraction * DeltaRad) / Math.Sin(DeltaRad)
+        I = (Facteur1 * CosLat1rad * CosLon1rad) + (Facteur2 * CosLat2rad * CosLon2rad)
+        J = (Facteur1 * CosLat1rad * SinLon1rad) + (Facteur2 * CosLat2rad * SinLon2rad)
+        K = (Facteur1 * SinLat1rad) + (Facteur2 * SinLat2rad)
         Lat3rad = Math.Atan2(K, Math.Sqrt(I * I + J * J))
         Lon3rad = Math.Atan2(J, I)
 
@@ -358,10 +358,10 @@ Public Class GPS
 
         Dim Lat3rad As Double = (Lat1rad + Lat2rad) / 2
         Dim Lon3rad As Double
-        Dim TrigQ As Double = Math.Tan(Math.PI / 4 + (Lat1rad / 2))
-        Dim TrigL1 As Double = Math.Tan(Math.PI / 4 + (Lat2rad / 2))
-        Dim TrigL2 As Double = Math.Tan(Math.PI / 4 + (Lat3rad / 2))
-        Lon3rad = (DeltaLonrad * Math.Log(TrigL2) + Lon1rad * Math.Log(TrigL1) - Lon2rad * Math.Log(TrigQ)) / Math.Log(TrigL1 / TrigQ)
+        Dim Trig1 As Double = Math.Tan(Math.PI / 4 + (Lat1rad / 2))
+        Dim Trig2 As Double = Math.Tan(Math.PI / 4 + (Lat2rad / 2))
+        Dim Trig3 As Double = Math.Tan(Math.PI / 4 + (Lat3rad / 2))
+        Lon3rad = (DeltaLonrad * Math.Log(Trig3) + Lon1rad * Math.Log(Trig2) - Lon2rad * Math.Log(Trig1)) / Math.Log(Trig2 / Trig1)
 
         Dim Coordonnee3 As New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
 
@@ -379,12 +379,12 @@ Public Class GPS
         Dim Lat2rad, Lon2rad As Double
 
         Dim DeltaRad As Double = Distance / RAYON_SEMI_MAJOR
-        Dim Angle3rad As Double = ConvertirEnRadian(Angle)
-        Dim SinC2Cos1 As Double = Math.Sin(Lat1rad) * Math.Cos(DeltaRad) + Math.Cos(Lat1rad) * Math.Sin(DeltaRad) * Math.Cos(Angle3rad)
+        Dim AngleRad As Double = ConvertirEnRadian(Angle)
+        Dim SinLat2 As Double = Math.Sin(Lat1rad) * Math.Cos(DeltaRad) + Math.Cos(Lat1rad) * Math.Sin(DeltaRad) * Math.Cos(AngleRad)
 
-        Lat2rad = Math.Asin(SinC2Cos1)
-        Dim X As Double = Math.Sin(Angle3rad) * Math.Sin(DeltaRad) * Math.Cos(Lat1rad)
-        Dim Y As Double = Math.Cos(DeltaRad) - Math.Sin(Lat1rad) * SinC2Cos1
+        Lat2rad = Math.Asin(SinLat2)
+        Dim X As Double = Math.Sin(AngleRad) * Math.Sin(DeltaRad) * Math.Cos(Lat1rad)
+        Dim Y As Double = Math.Cos(DeltaRad) - Math.Sin(Lat1rad) * SinLat2
         Lon2rad = Lon1rad + Math.Atan2(X, Y)
 
         Dim Coordonnee2 As New CoordonneeLatLon(ConvertirEnDegres(Lat2rad), ConvertirEnDegres(Lon2rad))
@@ -402,8 +402,8 @@ Public Class GPS
         Dim Lat2rad, Lon2rad As Double
 
         Dim DeltaRad As Double = Distance / RAYON_SEMI_MAJOR
-        Dim Angle3rad As Double = ConvertirEnRadian(Angle)
-        Dim DeltaLatrad As Double = DeltaRad * Math.Cos(Angle3rad)
+        Dim AngleRad As Double = ConvertirEnRadian(Angle)
+        Dim DeltaLatrad As Double = DeltaRad * Math.Cos(AngleRad)
 
         Lat2rad = Lat1rad + DeltaLatrad
         ' A path past a pole is reflected back: 95° becomes 85°.
@@ -423,7 +423,7 @@ Public Class GPS
         Else
             Q = Math.Cos(Lat1rad)
         End If
-        Dim DeltaLonrad As Double = DeltaRad * Math.Sin(Angle3rad) / Q
+        Dim DeltaLonrad As Double = DeltaRad * Math.Sin(AngleRad) / Q
         Lon2rad = Lon1rad + DeltaLonrad
 
         Dim Coordonnee2 As New CoordonneeLatLon(ConvertirEnDegres(Lat2rad), ConvertirEnDegres(Lon2rad))
