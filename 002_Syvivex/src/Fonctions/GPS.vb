@@ -289,9 +289,7 @@ Public Class GPS
         Lon3rad = Lon1rad + Math.Atan2(By, Math.Cos(Lat1rad) + Bx)
 
         ' (x + 540) Mod 360 - 180 brings the longitude into [-180, 180); 190 becomes -170.
-        Dim Coordonnee3 As New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
-
-        Return Coordonnee3
+        Return New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
     End Function
 
 
@@ -333,9 +331,7 @@ Public Class GPS
         Lat3rad = Math.Atan2(K, Math.Sqrt(I * I + J * J))
         Lon3rad = Math.Atan2(J, I)
 
-        Dim Coordonnee3 As New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
-
-        Return Coordonnee3
+        Return New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
     End Function
 
 
@@ -363,9 +359,7 @@ Public Class GPS
         Dim Trig3 As Double = Math.Tan(Math.PI / 4 + (Lat3rad / 2))
         Lon3rad = (DeltaLonrad * Math.Log(Trig3) + Lon1rad * Math.Log(Trig2) - Lon2rad * Math.Log(Trig1)) / Math.Log(Trig2 / Trig1)
 
-        Dim Coordonnee3 As New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
-
-        Return Coordonnee3
+        Return New CoordonneeLatLon(ConvertirEnDegres(Lat3rad), (ConvertirEnDegres(Lon3rad) + 540) Mod 360 - 180)
     End Function
 
 
@@ -387,9 +381,7 @@ Public Class GPS
         Dim Y As Double = Math.Cos(DeltaRad) - Math.Sin(Lat1rad) * SinLat2
         Lon2rad = Lon1rad + Math.Atan2(X, Y)
 
-        Dim Coordonnee2 As New CoordonneeLatLon(ConvertirEnDegres(Lat2rad), ConvertirEnDegres(Lon2rad))
-
-        Return Coordonnee2
+        Return New CoordonneeLatLon(ConvertirEnDegres(Lat2rad), ConvertirEnDegres(Lon2rad))
     End Function
 
 
@@ -426,9 +418,7 @@ Public Class GPS
         Dim DeltaLonrad As Double = DeltaRad * Math.Sin(AngleRad) / Q
         Lon2rad = Lon1rad + DeltaLonrad
 
-        Dim Coordonnee2 As New CoordonneeLatLon(ConvertirEnDegres(Lat2rad), ConvertirEnDegres(Lon2rad))
-
-        Return Coordonnee2
+        Return New CoordonneeLatLon(ConvertirEnDegres(Lat2rad), ConvertirEnDegres(Lon2rad))
     End Function
 
 
