@@ -749,8 +749,7 @@ Public Class FTP
         If Not (_MonThreadFtp Is Nothing) AndAlso _MonThreadFtp.IsAlive Then
             _AnnulerTransfert = True
 
-            Dim result As Boolean = _MonThreadFtp.Join(2000)
-            If Not result Then
+            If Not _MonThreadFtp.Join(2000) Then
                 _MonThreadFtp.Abort()
                 _MonThreadFtp.Join()
             End If
