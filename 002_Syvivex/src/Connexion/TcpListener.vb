@@ -226,7 +226,6 @@ Namespace Connexion
         Private Sub BeginAcceptTcpClientCallBack(ByVal ar As System.IAsyncResult)
             Dim TcpClient As System.Net.Sockets.TcpClient
             Dim Client As Client = Nothing
-            Dim NombreClients As Integer
             Dim NewClient As Boolean = False
             Try
                 SyncLock mSyncObjet
@@ -241,7 +240,6 @@ Namespace Connexion
                             NewClient = True
                             LogInfo(TraceLevel.Info, "Connexion client : " & Client.InfoClient.IpDistanteEndPoint.ToString & " (" & mClients.Count & " clients)")
                         End If
-                        NombreClients = mClients.Count
                     End If
                 End SyncLock
                 ' Events are raised after the lock is released, so handler code never runs while
