@@ -678,12 +678,12 @@ Public Class Systeme
 #Region "Routines"
 
     Public Sub New()
-        ' 18 matches NB_CANAUX and the number of EnumCanalSyvivex values.
-        _BruitCanal = New Byte(18 - 1) {}
-        _NiveauCanal = New Byte(18 - 1) {}
-        _EtatCanal = New EnumEtatCanal(18 - 1) {}
-        _DernierPassage = New String(18 - 1) {}
-        _TempsTranspondeursManques = New Integer(18 - 1) {}
+        ' NB_CANAUX matches the number of EnumCanalSyvivex values.
+        _BruitCanal = New Byte(NB_CANAUX - 1) {}
+        _NiveauCanal = New Byte(NB_CANAUX - 1) {}
+        _EtatCanal = New EnumEtatCanal(NB_CANAUX - 1) {}
+        _DernierPassage = New String(NB_CANAUX - 1) {}
+        _TempsTranspondeursManques = New Integer(NB_CANAUX - 1) {}
         _Configuration = New Configuration
         _SerialPort = Nothing
         _UdpClient = Nothing
@@ -702,7 +702,7 @@ Public Class Systeme
         _AcquittementAutomatique = False
         _EtatAutomatique = False
         _DetecterTranspondeursManques = False
-        Array.Clear(_TempsTranspondeursManques, 0, 18)
+        Array.Clear(_TempsTranspondeursManques, 0, NB_CANAUX)
 
 #End Region
 
@@ -748,9 +748,9 @@ Public Class Systeme
         ' Allows the first RFID poll at the next timer tick.
         _InterrogerChronometreRFID = True
 
-        Array.Clear(_BruitCanal, 0, 18)
-        Array.Clear(_NiveauCanal, 0, 18)
-        Array.Clear(_DernierPassage, 0, 18)
+        Array.Clear(_BruitCanal, 0, NB_CANAUX)
+        Array.Clear(_NiveauCanal, 0, NB_CANAUX)
+        Array.Clear(_DernierPassage, 0, NB_CANAUX)
     End Sub
 
     ''' <summary>
@@ -2968,7 +2968,7 @@ Public Class Systeme
                 EstPasEtatStop = False
             End If
 
-            For i = 2 To 18 - 1
+            For i = 2 To NB_CANAUX - 1
                 If EstPasEtatStop Then
                     If Trame.Chars(21 + i) = "0"c Then
                         _EtatCanal(i) = EnumEtatCanal.Arrete
