@@ -1310,7 +1310,7 @@ Public Class Systeme
     Public Function ObtenirPassage(ByVal Trame As String, Optional ByVal LectureFichierPassage As Boolean = False) As EventArgsPassage
         Dim _Passage As New EventArgsPassage
         Dim Canal As String
-        Dim HeadRace As String
+        Dim TexteHexa As String
         Dim HeurePassage As TimeSpan
         Dim Heure As Integer
         Dim Minute As Integer
@@ -1456,27 +1456,27 @@ Public Class Systeme
                 ' reception of 18 gives 56, which is "38" in hex, so the seconds become 38. A
                 ' negative result gives hex text that is not decimal, so the field becomes 0.
                 Seconde = Seconde - _Passage.Reception
-                HeadRace = Convert.ToString(Seconde, 16)
-                Integer.TryParse(HeadRace, Seconde)
+                TexteHexa = Convert.ToString(Seconde, 16)
+                Integer.TryParse(TexteHexa, Seconde)
 
                 Integer.TryParse(Trame.Substring(16, 2), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Centieme)
                 Centieme = Centieme - _Passage.Reception
-                HeadRace = Convert.ToString(Centieme, 16)
-                Integer.TryParse(HeadRace, Centieme)
+                TexteHexa = Convert.ToString(Centieme, 16)
+                Integer.TryParse(TexteHexa, Centieme)
 
                 Integer.TryParse(Trame.Substring(10, 2), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Heure)
                 ' Hours subtract reception, level and battery; minutes subtract the level only.
                 Heure = Heure - _Passage.Reception - _Passage.Niveau - _Passage.Batterie
-                HeadRace = Convert.ToString(Heure, 16)
-                Integer.TryParse(HeadRace, Heure)
+                TexteHexa = Convert.ToString(Heure, 16)
+                Integer.TryParse(TexteHexa, Heure)
 
                 ' One hex digit of milliseconds, added to hundredths times 10.
                 Integer.TryParse(Trame.Substring(18, 1), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Millieme)
 
                 Integer.TryParse(Trame.Substring(12, 2), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Minute)
                 Minute = Minute - _Passage.Niveau
-                HeadRace = Convert.ToString(Minute, 16)
-                Integer.TryParse(HeadRace, Minute)
+                TexteHexa = Convert.ToString(Minute, 16)
+                Integer.TryParse(TexteHexa, Minute)
 
                 If Not EstCrypte Then
                     Integer.TryParse(Trame.Substring(4, 6), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, _Passage.Transpondeur)
@@ -1486,8 +1486,8 @@ Public Class Systeme
 
                 ' Niveau gets the same hex-to-decimal reading only here, after the hour and minute
                 ' offsets used its raw value.
-                HeadRace = Convert.ToString(_Passage.Niveau, 16)
-                Byte.TryParse(HeadRace, _Passage.Niveau)
+                TexteHexa = Convert.ToString(_Passage.Niveau, 16)
+                Byte.TryParse(TexteHexa, _Passage.Niveau)
                 HeurePassage = New TimeSpan(0, Heure, Minute, Seconde, Centieme * 10 + Millieme)
                 If _Passage.Transpondeur <> 255 Then
                     _Passage.TempsTranspondeur = HeurePassage
