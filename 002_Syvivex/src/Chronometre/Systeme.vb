@@ -1714,7 +1714,7 @@ Public Class Systeme
                             Octets = New Byte() {27, 17}
 
                         Case EnumProtocole.SyvivexDistantRFID19200
-                            Octets = New Byte() {27, 17, CODE_ASCII_1, 57, CODE_ASCII_C}
+                            Octets = New Byte() {27, 17, CODE_ASCII_1, 57, 67}
                     End Select
 
                 Case EnumCommande.DernierPassage
@@ -1886,7 +1886,7 @@ Public Class Systeme
                 Case EnumCommande.ProtocoleDistantSyvivex
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, 16, 48, CODE_ASCII_1, 18}
+                            Octets = New Byte() {27, 16, 48, 49, 18}
 
                     End Select
 
@@ -1931,21 +1931,21 @@ Public Class Systeme
                 Case EnumCommande.Mode1Antenne
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, CODE_ASCII_SOH, CODE_ASCII_1, 172, 210}
+                            Octets = New Byte() {27, 1, CODE_ASCII_1, 172, 210}
 
                     End Select
 
                 Case EnumCommande.Mode2Antennes
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, CODE_ASCII_SOH, 50, 158, 73}
+                            Octets = New Byte() {27, 1, 50, 158, 73}
 
                     End Select
 
                 Case EnumCommande.Mode4Antennes
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, CODE_ASCII_SOH, 51, 143, 192}
+                            Octets = New Byte() {27, 1, 51, 143, 192}
 
                     End Select
 
