@@ -1914,7 +1914,7 @@ Public Class Systeme
                                 If Canal < 1 OrElse Canal > 8 Then
                                     Canal = 1
                                 End If
-                                Octets = New Byte() {27, 3, CType(Canal + 48, Byte), CType(0, Byte), 0}
+                                Octets = New Byte() {27, 3, CType(Canal + 48, Byte), 0, 0}
 
 
                                 'Création du checksum
