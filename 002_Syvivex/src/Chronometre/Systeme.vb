@@ -2321,7 +2321,7 @@ Public Class Systeme
                             Index = Texte.IndexOf("netmask ", StringComparison.OrdinalIgnoreCase)
                             If Index <> -1 Then
                                 Index = Index + 8
-                                IndexFin = Texte.IndexOf(Convert.ToChar(13), Index)
+                                IndexFin = Texte.IndexOf(ControlChars.Cr, Index)
                                 If IndexFin <> -1 Then
                                     _ConfigurationModuleEthernet.IpMasque = Texte.Substring(Index, IndexFin - Index)
                                 End If
