@@ -678,12 +678,12 @@ Public Class Systeme
 #Region "Routines"
 
     Public Sub New()
-        ' 18 matches NB_CANAUX and the number of EnumCanalSyvivex values.
-        _BruitCanal = New Byte(18 - 1) {}
-        _NiveauCanal = New Byte(18 - 1) {}
-        _EtatCanal = New EnumEtatCanal(18 - 1) {}
-        _DernierPassage = New String(18 - 1) {}
-        _TempsTranspondeursManques = New Integer(18 - 1) {}
+        ' NB_CANAUX matches the number of EnumCanalSyvivex values.
+        _BruitCanal = New Byte(NB_CANAUX - 1) {}
+        _NiveauCanal = New Byte(NB_CANAUX - 1) {}
+        _EtatCanal = New EnumEtatCanal(NB_CANAUX - 1) {}
+        _DernierPassage = New String(NB_CANAUX - 1) {}
+        _TempsTranspondeursManques = New Integer(NB_CANAUX - 1) {}
         _Configuration = New Configuration
         _SerialPort = Nothing
         _UdpClient = Nothing
@@ -702,7 +702,7 @@ Public Class Systeme
         _AcquittementAutomatique = False
         _EtatAutomatique = False
         _DetecterTranspondeursManques = False
-        Array.Clear(_TempsTranspondeursManques, 0, 18)
+        Array.Clear(_TempsTranspondeursManques, 0, NB_CANAUX)
 
 #End Region
 
@@ -748,9 +748,9 @@ Public Class Systeme
         ' Allows the first RFID poll at the next timer tick.
         _InterrogerChronometreRFID = True
 
-        Array.Clear(_BruitCanal, 0, 18)
-        Array.Clear(_NiveauCanal, 0, 18)
-        Array.Clear(_DernierPassage, 0, 18)
+        Array.Clear(_BruitCanal, 0, NB_CANAUX)
+        Array.Clear(_NiveauCanal, 0, NB_CANAUX)
+        Array.Clear(_DernierPassage, 0, NB_CANAUX)
     End Sub
 
     ''' <summary>
@@ -1310,7 +1310,7 @@ Public Class Systeme
     Public Function ObtenirPassage(ByVal Trame As String, Optional ByVal LectureFichierPassage As Boolean = False) As EventArgsPassage
         Dim _Passage As New EventArgsPassage
         Dim Canal As String
-        Dim HeadRace As String
+        Dim TexteHexa As String
         Dim HeurePassage As TimeSpan
         Dim Heure As Integer
         Dim Minute As Integer
@@ -1456,27 +1456,27 @@ Public Class Systeme
                 ' reception of 18 gives 56, which is "38" in hex, so the seconds become 38. A
                 ' negative result gives hex text that is not decimal, so the field becomes 0.
                 Seconde = Seconde - _Passage.Reception
-                HeadRace = Convert.ToString(Seconde, 16)
-                Integer.TryParse(HeadRace, Seconde)
+                TexteHexa = Convert.ToString(Seconde, 16)
+                Integer.TryParse(TexteHexa, Seconde)
 
                 Integer.TryParse(Trame.Substring(16, 2), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Centieme)
                 Centieme = Centieme - _Passage.Reception
-                HeadRace = Convert.ToString(Centieme, 16)
-                Integer.TryParse(HeadRace, Centieme)
+                TexteHexa = Convert.ToString(Centieme, 16)
+                Integer.TryParse(TexteHexa, Centieme)
 
                 Integer.TryParse(Trame.Substring(10, 2), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Heure)
                 ' Hours subtract reception, level and battery; minutes subtract the level only.
                 Heure = Heure - _Passage.Reception - _Passage.Niveau - _Passage.Batterie
-                HeadRace = Convert.ToString(Heure, 16)
-                Integer.TryParse(HeadRace, Heure)
+                TexteHexa = Convert.ToString(Heure, 16)
+                Integer.TryParse(TexteHexa, Heure)
 
                 ' One hex digit of milliseconds, added to hundredths times 10.
                 Integer.TryParse(Trame.Substring(18, 1), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Millieme)
 
                 Integer.TryParse(Trame.Substring(12, 2), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, Minute)
                 Minute = Minute - _Passage.Niveau
-                HeadRace = Convert.ToString(Minute, 16)
-                Integer.TryParse(HeadRace, Minute)
+                TexteHexa = Convert.ToString(Minute, 16)
+                Integer.TryParse(TexteHexa, Minute)
 
                 If Not EstCrypte Then
                     Integer.TryParse(Trame.Substring(4, 6), Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, _Passage.Transpondeur)
@@ -1486,8 +1486,8 @@ Public Class Systeme
 
                 ' Niveau gets the same hex-to-decimal reading only here, after the hour and minute
                 ' offsets used its raw value.
-                HeadRace = Convert.ToString(_Passage.Niveau, 16)
-                Byte.TryParse(HeadRace, _Passage.Niveau)
+                TexteHexa = Convert.ToString(_Passage.Niveau, 16)
+                Byte.TryParse(TexteHexa, _Passage.Niveau)
                 HeurePassage = New TimeSpan(0, Heure, Minute, Seconde, Centieme * 10 + Millieme)
                 If _Passage.Transpondeur <> 255 Then
                     _Passage.TempsTranspondeur = HeurePassage
@@ -1714,7 +1714,7 @@ Public Class Systeme
                             Octets = New Byte() {27, 17}
 
                         Case EnumProtocole.SyvivexDistantRFID19200
-                            Octets = New Byte() {27, 17, CODE_ASCII_1, 57, CODE_ASCII_C}
+                            Octets = New Byte() {27, 17, CODE_ASCII_1, 57, 67}
                     End Select
 
                 Case EnumCommande.DernierPassage
@@ -1886,7 +1886,7 @@ Public Class Systeme
                 Case EnumCommande.ProtocoleDistantSyvivex
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, 16, 48, CODE_ASCII_1, 18}
+                            Octets = New Byte() {27, 16, 48, 49, 18}
 
                     End Select
 
@@ -1914,7 +1914,7 @@ Public Class Systeme
                                 If Canal < 1 OrElse Canal > 8 Then
                                     Canal = 1
                                 End If
-                                Octets = New Byte() {27, 3, CType(Canal + 48, Byte), CType(0, Byte), 0}
+                                Octets = New Byte() {27, 3, CType(Canal + 48, Byte), 0, 0}
 
 
                                 'Création du checksum
@@ -1931,21 +1931,21 @@ Public Class Systeme
                 Case EnumCommande.Mode1Antenne
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, CODE_ASCII_SOH, CODE_ASCII_1, 172, 210}
+                            Octets = New Byte() {27, 1, CODE_ASCII_1, 172, 210}
 
                     End Select
 
                 Case EnumCommande.Mode2Antennes
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, CODE_ASCII_SOH, 50, 158, 73}
+                            Octets = New Byte() {27, 1, 50, 158, 73}
 
                     End Select
 
                 Case EnumCommande.Mode4Antennes
                     Select Case _Protocole
                         Case EnumProtocole.SyvivexDistantRFID19200, EnumProtocole.SyvivexDistantRFID9600
-                            Octets = New Byte() {27, CODE_ASCII_SOH, 51, 143, 192}
+                            Octets = New Byte() {27, 1, 51, 143, 192}
 
                     End Select
 
@@ -2321,7 +2321,7 @@ Public Class Systeme
                             Index = Texte.IndexOf("netmask ", StringComparison.OrdinalIgnoreCase)
                             If Index <> -1 Then
                                 Index = Index + 8
-                                IndexFin = Texte.IndexOf(Convert.ToChar(13), Index)
+                                IndexFin = Texte.IndexOf(ControlChars.Cr, Index)
                                 If IndexFin <> -1 Then
                                     _ConfigurationModuleEthernet.IpMasque = Texte.Substring(Index, IndexFin - Index)
                                 End If
@@ -2968,7 +2968,7 @@ Public Class Systeme
                 EstPasEtatStop = False
             End If
 
-            For i = 2 To 18 - 1
+            For i = 2 To NB_CANAUX - 1
                 If EstPasEtatStop Then
                     If Trame.Chars(21 + i) = "0"c Then
                         _EtatCanal(i) = EnumEtatCanal.Arrete
