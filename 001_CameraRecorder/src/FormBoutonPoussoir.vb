@@ -72,9 +72,6 @@ Public Class FormBoutonPoussoir
 
     Private Sub AfficherTexteCulture()
 
-        Dim Items As New List(Of Syvivex.Controles.IntItem)
-
-
         ' Titre de la fenêtre
         Me.Text = My.Resources.lang.ConnexionSystemeChronometrage
 
@@ -251,9 +248,7 @@ Public Class FormBoutonPoussoir
             ' Fermer la connexion
             _BoutonPoussoir.FermerConnexion()
 
-            Dim Result As DialogResult
-
-            Result = MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirDetecte, My.Resources.lang.Information, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirDetecte, My.Resources.lang.Information, MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
 
@@ -272,9 +267,7 @@ Public Class FormBoutonPoussoir
         ' Fermer la connexion
         _BoutonPoussoir.FermerConnexion()
 
-        Dim Result As DialogResult
-
-        Result = MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirPasDetecte, My.Resources.lang.Erreur, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirPasDetecte, My.Resources.lang.Erreur, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
     End Sub
 

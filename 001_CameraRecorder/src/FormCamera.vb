@@ -13,7 +13,6 @@ Public Class FormCamera
     End Sub
 
     Private Sub AfficherTexteCulture()
-        Dim Items As New List(Of Syvivex.Controles.IntItem)
         Me.Text = My.Resources.lang.ConnexionCamera
         gbCamera.Text = My.Resources.lang.Camera
         lblAdresseIp.Text = My.Resources.lang.AdresseIp & " :"
