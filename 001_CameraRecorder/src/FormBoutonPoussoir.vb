@@ -132,24 +132,24 @@ Public Class FormBoutonPoussoir
 
     Private Sub LireDonnees()
 
-        Dim PortSerie As Parametres
+        Dim Parametre As Parametres
 
         ' Lire le paramétrage
-        PortSerie = FormMain.Parametres
+        Parametre = FormMain.Parametres
 
 
-        chkActiver.Checked = PortSerie.ActiverBoutonPoussoir
+        chkActiver.Checked = Parametre.ActiverBoutonPoussoir
 
         ' Si le port est disponible alors le sélectionner
         ' Sinon sélectionner le premier
-        If cbPortSerie.Items.Contains(PortSerie.PortSerieBoutonPoussoir) Then
-            cbPortSerie.SelectedItem = PortSerie.PortSerieBoutonPoussoir
+        If cbPortSerie.Items.Contains(Parametre.PortSerieBoutonPoussoir) Then
+            cbPortSerie.SelectedItem = Parametre.PortSerieBoutonPoussoir
         Else
             If cbPortSerie.Items.Count > 0 Then cbPortSerie.SelectedIndex = 0
         End If
 
         ' Libèrer les ressources
-        PortSerie = Nothing
+        Parametre = Nothing
 
     End Sub
 
