@@ -22,7 +22,7 @@ Public Class FormChronometre
         Call LireDonnees()
     End Sub
 
-    Private Sub FormSystemesChronometrage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FormChronometre_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Closes any connection left open by a test still in progress.
         _Chronometre.FermerConnexion()
     End Sub
