@@ -32,7 +32,7 @@ Partial Class FormBoutonPoussoir
         Me.btRafraichirPortSerie = New System.Windows.Forms.Button()
         Me.btAnnuler = New System.Windows.Forms.Button()
         Me.btOK = New System.Windows.Forms.Button()
-        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.TimerTest = New System.Windows.Forms.Timer(Me.components)
         Me.gbBoutonPoussoir.SuspendLayout()
         Me.pActiver.SuspendLayout()
         Me.SuspendLayout()
@@ -145,9 +145,9 @@ Partial Class FormBoutonPoussoir
         Me.btOK.Text = "btOK"
         Me.btOK.UseVisualStyleBackColor = True
         '
-        'Timer1
+        'TimerTest
         '
-        Me.Timer1.Interval = 3000
+        Me.TimerTest.Interval = 3000
         '
         'FormBoutonPoussoir
         '
@@ -183,5 +183,5 @@ Partial Class FormBoutonPoussoir
     Friend WithEvents btOK As System.Windows.Forms.Button
     Friend WithEvents lblPortSerie As System.Windows.Forms.Label
     Friend WithEvents pActiver As System.Windows.Forms.Panel
-    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents TimerTest As System.Windows.Forms.Timer
 End Class

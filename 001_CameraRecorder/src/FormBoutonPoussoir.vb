@@ -184,7 +184,7 @@ Public Class FormBoutonPoussoir
 
     Private Sub ActiverTimer(ByVal Activer As Boolean)
 
-        Timer1.Enabled = Activer
+        TimerTest.Enabled = Activer
 
         ' The whole form stays disabled while waiting, so the port cannot be changed and the
         ' dialog cannot be closed mid-test. The WinForms timer still ticks and re-enables it.
@@ -259,7 +259,7 @@ Public Class FormBoutonPoussoir
     ''' No press came within 3000 ms. Whichever of this tick or a press comes first stops the timer,
     ''' closes the connection and re-enables the form.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+    Private Sub TimerTest_Tick(sender As Object, e As EventArgs) Handles TimerTest.Tick
 
         ' Désactiver le timer
         ActiverTimer(False)

@@ -25,7 +25,7 @@ Partial Class FormChronometre
         Me.components = New System.ComponentModel.Container()
         Me.btAnnuler = New System.Windows.Forms.Button()
         Me.btOK = New System.Windows.Forms.Button()
-        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.TimerTest = New System.Windows.Forms.Timer(Me.components)
         Me.gbSystemeChronometrage = New Syvivex.Controles.GroupBox()
         Me.chkActiver = New System.Windows.Forms.CheckBox()
         Me.pActiver = New System.Windows.Forms.Panel()
@@ -74,9 +74,9 @@ Partial Class FormChronometre
         Me.btOK.Text = "btOK"
         Me.btOK.UseVisualStyleBackColor = True
         '
-        'Timer1
+        'TimerTest
         '
-        Me.Timer1.Interval = 500
+        Me.TimerTest.Interval = 500
         '
         'gbSystemeChronometrage
         '
@@ -352,7 +352,7 @@ Partial Class FormChronometre
     Friend WithEvents ipAdresseDistante As Syvivex.Controles.IpAddressControl
     Friend WithEvents btTester As System.Windows.Forms.Button
     Friend WithEvents btRafraichirPortSerie As System.Windows.Forms.Button
-    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents TimerTest As System.Windows.Forms.Timer
     Friend WithEvents gbSystemeChronometrage As Syvivex.Controles.GroupBox
     Friend WithEvents pActiver As System.Windows.Forms.Panel
     Friend WithEvents chkActiver As System.Windows.Forms.CheckBox

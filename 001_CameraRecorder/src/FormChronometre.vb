@@ -265,8 +265,8 @@ Public Class FormChronometre
             Else
                 _Chronometre.OuvrirConnexion(_ChronometreConnexion.AdresseIP, _ChronometreConnexion.PortDistant, _ChronometreConnexion.Protocole, "", _ChronometreConnexion.PortLocal)
             End If
-            Timer1.Enabled = True
-            ' The whole form stays disabled until Timer1_Tick ends the test, which blocks a second
+            TimerTest.Enabled = True
+            ' The whole form stays disabled until TimerTest_Tick ends the test, which blocks a second
             ' test from starting while one is pending.
             Me.Enabled = False
         Catch ex As Exception
@@ -277,7 +277,7 @@ Public Class FormChronometre
     Private Sub Chronometre_EtatRecu(ByVal Sender As Object, ByVal e As System.EventArgs) Handles _Chronometre.EtatRecu
         Try
             ' The Systeme events can be raised off the UI thread; BeginInvoke queues the handler
-            ' so _Test is only written on the UI thread that Timer1_Tick reads it from.
+            ' so _Test is only written on the UI thread that TimerTest_Tick reads it from.
             If Me.InvokeRequired = True Then
                 Me.BeginInvoke(New DelegateChronometreEtatRecu(AddressOf Chronometre_EtatRecu), New Object() {Sender, e})
             Else
@@ -304,11 +304,11 @@ Public Class FormChronometre
         End Try
     End Sub
 
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        ' Timer1 ticks every 500 ms, so with no reply the test ends on the first tick past 3 s,
+    Private Sub TimerTest_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerTest.Tick
+        ' TimerTest ticks every 500 ms, so with no reply the test ends on the first tick past 3 s,
         ' about 3.5 s after the click.
         If _Test = True OrElse Date.Now.Subtract(_DateHeureTest).TotalSeconds > 3 Then
-            Timer1.Enabled = False
+            TimerTest.Enabled = False
             Me.Enabled = True
             _Chronometre.FermerConnexion()
 

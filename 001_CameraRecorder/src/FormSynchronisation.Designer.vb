@@ -25,7 +25,7 @@ Partial Class FormSynchronisation
         Me.components = New System.ComponentModel.Container()
         Me.btAnnuler = New System.Windows.Forms.Button()
         Me.btOK = New System.Windows.Forms.Button()
-        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.TimerAffichage = New System.Windows.Forms.Timer(Me.components)
         Me.gbSynchronisation = New Syvivex.Controles.GroupBox()
         Me.lblSynchronisationImageAffichee = New System.Windows.Forms.Label()
         Me.btSynchronisationImageAffichee = New System.Windows.Forms.Button()
@@ -63,9 +63,9 @@ Partial Class FormSynchronisation
         Me.btOK.Text = "btOK"
         Me.btOK.UseVisualStyleBackColor = True
         '
-        'Timer1
+        'TimerAffichage
         '
-        Me.Timer1.Enabled = True
+        Me.TimerAffichage.Enabled = True
         '
         'gbSynchronisation
         '
@@ -238,7 +238,7 @@ Partial Class FormSynchronisation
     Friend WithEvents lblDateHeure As System.Windows.Forms.Label
     Friend WithEvents lblSynchronisationManuelle As System.Windows.Forms.Label
     Friend WithEvents lblTempsEcouleValeur As System.Windows.Forms.Label
-    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents TimerAffichage As System.Windows.Forms.Timer
     Friend WithEvents tsSynchronisationManuelle As Syvivex.Controles.TimeSpanControl
     Friend WithEvents btSynchronisationManuelle As System.Windows.Forms.Button
     Friend WithEvents lblSynchronisationPassageCellule As System.Windows.Forms.Label

@@ -3,7 +3,7 @@ Imports Syvivex.Genie
 
 ''' <summary>
 ''' Dialog that sets FormMain.FichierCamera.DateHeureSynchronisation in one of three ways, and shows
-''' the current time and elapsed time on each Timer1 tick.
+''' the current time and elapsed time on each TimerAffichage tick.
 ''' </summary>
 Public Class FormSynchronisation
 
@@ -86,7 +86,7 @@ Public Class FormSynchronisation
 
     End Sub
 
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+    Private Sub TimerAffichage_Tick(sender As Object, e As EventArgs) Handles TimerAffichage.Tick
 
         Dim DateHeure As Date
         Dim TempsEcoule As TimeSpan
