@@ -72,9 +72,6 @@ Public Class FormBoutonPoussoir
 
     Private Sub AfficherTexteCulture()
 
-        Dim Items As New List(Of Syvivex.Controles.IntItem)
-
-
         ' Titre de la fenêtre
         Me.Text = My.Resources.lang.ConnexionSystemeChronometrage
 
@@ -135,24 +132,24 @@ Public Class FormBoutonPoussoir
 
     Private Sub LireDonnees()
 
-        Dim PortSerie As Parametres
+        Dim Parametre As Parametres
 
         ' Lire le paramétrage
-        PortSerie = FormMain.Parametres
+        Parametre = FormMain.Parametres
 
 
-        chkActiver.Checked = PortSerie.ActiverBoutonPoussoir
+        chkActiver.Checked = Parametre.ActiverBoutonPoussoir
 
         ' Si le port est disponible alors le sélectionner
         ' Sinon sélectionner le premier
-        If cbPortSerie.Items.Contains(PortSerie.PortSerieBoutonPoussoir) Then
-            cbPortSerie.SelectedItem = PortSerie.PortSerieBoutonPoussoir
+        If cbPortSerie.Items.Contains(Parametre.PortSerieBoutonPoussoir) Then
+            cbPortSerie.SelectedItem = Parametre.PortSerieBoutonPoussoir
         Else
             If cbPortSerie.Items.Count > 0 Then cbPortSerie.SelectedIndex = 0
         End If
 
         ' Libèrer les ressources
-        PortSerie = Nothing
+        Parametre = Nothing
 
     End Sub
 
@@ -187,7 +184,7 @@ Public Class FormBoutonPoussoir
 
     Private Sub ActiverTimer(ByVal Activer As Boolean)
 
-        Timer1.Enabled = Activer
+        TimerTest.Enabled = Activer
 
         ' The whole form stays disabled while waiting, so the port cannot be changed and the
         ' dialog cannot be closed mid-test. The WinForms timer still ticks and re-enables it.
@@ -251,9 +248,7 @@ Public Class FormBoutonPoussoir
             ' Fermer la connexion
             _BoutonPoussoir.FermerConnexion()
 
-            Dim Result As DialogResult
-
-            Result = MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirDetecte, My.Resources.lang.Information, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirDetecte, My.Resources.lang.Information, MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
 
@@ -264,7 +259,7 @@ Public Class FormBoutonPoussoir
     ''' No press came within 3000 ms. Whichever of this tick or a press comes first stops the timer,
     ''' closes the connection and re-enables the form.
     ''' </summary>
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+    Private Sub TimerTest_Tick(sender As Object, e As EventArgs) Handles TimerTest.Tick
 
         ' Désactiver le timer
         ActiverTimer(False)
@@ -272,9 +267,7 @@ Public Class FormBoutonPoussoir
         ' Fermer la connexion
         _BoutonPoussoir.FermerConnexion()
 
-        Dim Result As DialogResult
-
-        Result = MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirPasDetecte, My.Resources.lang.Erreur, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        MessageBox.Show(My.Resources.lang.MessageBoutonPoussoirPasDetecte, My.Resources.lang.Erreur, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
     End Sub
 
