@@ -540,8 +540,8 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 		If _LectureSeule = False Then
 			' Top-row (48 to 57) and keypad (96 to 105) digit keys are left to OnKeyPress. Every
 			' other key is handled here and suppressed below.
-			If (e.KeyCode >= 48 AndAlso e.KeyCode <= 57) OrElse
-					(e.KeyCode >= 96 AndAlso e.KeyCode <= 105) Then
+			If (e.KeyCode >= Keys.D0 AndAlso e.KeyCode <= Keys.D9) OrElse
+					(e.KeyCode >= Keys.NumPad0 AndAlso e.KeyCode <= Keys.NumPad9) Then
 				'pour permettre l'appel à OnKeyPress
 				e.Handled = False
 			Else
