@@ -278,7 +278,7 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 #Region "ms"
 						' The fraction is kept as a number of format digits. For example, "fff" on
 						' 1.2345 s gives 2,345,000 ticks \ 10,000 = 234.
-						champs.Nombre = (_Valeur.Ticks Mod 10000000) \ (10000000 \ CInt(Math.Pow(10, CompteurAutre)))
+						champs.Nombre = (_Valeur.Ticks Mod TimeSpan.TicksPerSecond) \ (TimeSpan.TicksPerSecond \ CInt(Math.Pow(10, CompteurAutre)))
 						champs.Taille = CompteurAutre
 						champs.NombreMin = 0
 						champs.NombreMax = Math.Pow(10, champs.Taille) - 1
@@ -340,8 +340,8 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 #Region "ms"
 				' These are the ticks for the fraction: 234 with three digits gives 234 × 10,000 =
 				' 2,340,000, replacing the sub-second ticks.
-				Dim ValeurMs As Integer = _FormatChamps.Item(compteurFormat).Nombre * (10000000 \ CInt(Math.Pow(10, _FormatChamps.Item(compteurFormat).Taille)))
-				_Valeur = _Valeur.Add(TimeSpan.FromTicks((ValeurMs - (_Valeur.Ticks Mod 10000000))))
+				Dim ValeurMs As Integer = _FormatChamps.Item(compteurFormat).Nombre * (TimeSpan.TicksPerSecond \ CInt(Math.Pow(10, _FormatChamps.Item(compteurFormat).Taille)))
+				_Valeur = _Valeur.Add(TimeSpan.FromTicks((ValeurMs - (_Valeur.Ticks Mod TimeSpan.TicksPerSecond))))
 				Pf = False
 #End Region
 			End If
