@@ -91,7 +91,7 @@ Public Class ColorTextBox
 
     Protected Overrides Sub OnLayout(ByVal levent As LayoutEventArgs)
         ' With a client height of 21, the swatch is 28 by 13 at 4, 4.
-        _RectCouleur = New Rectangle(4, 4, LARGEUR_COULEUR, ClientSize.Height - (2 * MARGES))
+        _RectCouleur = New Rectangle(MARGES, MARGES, LARGEUR_COULEUR, ClientSize.Height - (2 * MARGES))
 
         ' Setting ClientSize in the constructor triggers layout before the text box exists.
         If _txtCouleur IsNot Nothing Then
