@@ -355,7 +355,7 @@ Public Class ByteTextBox
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
         ' Dragging with a button held would extend the text selection, so it is set back to the
         ' current byte.
-        If Not (Control.MouseButtons = 0) Then
+        If Not (Control.MouseButtons = MouseButtons.None) Then
             SelectionnerChamps()
             HideCaret(MyBase.Handle)
         End If

@@ -258,7 +258,7 @@ Namespace Controles
 
         Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
             ' cacher le caret
-            If Windows.Forms.Control.MouseButtons <> 0 Then
+            If Windows.Forms.Control.MouseButtons <> MouseButtons.None Then
                 ' Dragging with a button held would stretch the selection. Reselecting keeps it on
                 ' the three digits of the current field.
                 SelectionnerChamps()
@@ -272,7 +272,7 @@ Namespace Controles
         ''' handler added in the constructor.
         ''' </summary>
         Private Sub MouseMoveControl2(ByVal sender As Object, ByVal e As MouseEventArgs)
-            If Windows.Forms.Control.MouseButtons <> 0 Then
+            If Windows.Forms.Control.MouseButtons <> MouseButtons.None Then
                 SelectionnerChamps()
                 API.HideCaret(Controls(1).Handle)
             End If

@@ -466,7 +466,7 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 	''' gère le click et la souris (restriction que sur le control visuel principal)
 	''' </summary>
 	Private Sub MouseMoveControl2(ByVal sender As Object, ByVal e As MouseEventArgs)
-		If MouseButtons <> 0 Then 'si le click est appuyé
+		If MouseButtons <> MouseButtons.None Then 'si le click est appuyé
 			Call SelectionnerChamps()
 
 			'cache le caret
@@ -478,7 +478,7 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 	''' gère le déplacement de la souris sur le control
 	''' </summary>
 	Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
-		If MouseButtons <> 0 Then 'si le click est appuyé
+		If MouseButtons <> MouseButtons.None Then 'si le click est appuyé
 			Call SelectionnerChamps()
 
 			'cache le caret
