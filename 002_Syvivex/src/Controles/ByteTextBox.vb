@@ -334,7 +334,7 @@ Public Class ByteTextBox
         If Me._OctetsParLigne Then
             ' Each earlier line break adds one character. With 4 bytes per line, byte 5 starts at
             ' 5 * 3 + 1 = 16.
-            MyBase.Select(Me._Index * 3 + CInt(Math.Floor(Me._Index \ Me._OctetsParLigne)), 2)
+            MyBase.Select(Me._Index * 3 + Me._Index \ Me._OctetsParLigne, 2)
         Else
             MyBase.Select(Me._Index * 3, 2)
         End If

@@ -368,7 +368,7 @@ Namespace Controles
         ''' empty array.
         ''' </summary>
         Private Sub MesurerLargeurCaracteres()
-            ReDim _LargeurCaracteres((CInt(MyBase.Text.Length - 1)))
+            ReDim _LargeurCaracteres(MyBase.Text.Length - 1)
 
             Dim i As Integer
             Dim g As Graphics
