@@ -483,29 +483,28 @@ Namespace Controles
 
         Private Function ObtenirRectangleImageTexte(ByVal Index As Integer, ByRef RectangleImage As Rectangle, ByRef RectangleTexte As Rectangle) As Drawing.Image
             Dim RectangleOnglet As Rectangle = ObtenirRectangleOnglet(Index)
-            Dim new_Image As Drawing.Image = Nothing
-            Dim H, W As Integer
+            Dim ImageOnglet As Drawing.Image = Nothing
+            Dim Largeur, Hauteur As Integer
 
             If ImageList IsNot Nothing Then
                 If TabPages(Index).ImageIndex <> -1 AndAlso ImageList.Images.Count > TabPages(Index).ImageIndex Then
-                    new_Image = ImageList.Images(TabPages(Index).ImageIndex)
+                    ImageOnglet = ImageList.Images(TabPages(Index).ImageIndex)
                 ElseIf TabPages(Index).ImageKey <> "" AndAlso ImageList.Images.ContainsKey(TabPages(Index).ImageKey) Then
-                    new_Image = ImageList.Images(TabPages(Index).ImageKey)
+                    ImageOnglet = ImageList.Images(TabPages(Index).ImageKey)
                 End If
             End If
 
-            If new_Image IsNot Nothing Then
-                ' H holds the usable width and W the usable height.
-                H = RectangleOnglet.Width - _ArrondiOnglet
-                W = RectangleOnglet.Height - 8
+            If ImageOnglet IsNot Nothing Then
+                Largeur = RectangleOnglet.Width - _ArrondiOnglet
+                Hauteur = RectangleOnglet.Height - 8
                 ' The image is drawn at its own size when it fits both ways. Otherwise it is drawn
                 ' as a square of the smaller usable side.
-                If H > new_Image.Width AndAlso W > new_Image.Height Then
-                    RectangleImage = New Rectangle(RectangleOnglet.X + (_ArrondiOnglet \ 2), (RectangleOnglet.Height - W) \ 2, new_Image.Width, new_Image.Height)
-                ElseIf H > W Then
-                    RectangleImage = New Rectangle(RectangleOnglet.X + (_ArrondiOnglet \ 2), MARGE_IMAGE, W, W)
+                If Largeur > ImageOnglet.Width AndAlso Hauteur > ImageOnglet.Height Then
+                    RectangleImage = New Rectangle(RectangleOnglet.X + (_ArrondiOnglet \ 2), (RectangleOnglet.Height - Hauteur) \ 2, ImageOnglet.Width, ImageOnglet.Height)
+                ElseIf Largeur > Hauteur Then
+                    RectangleImage = New Rectangle(RectangleOnglet.X + (_ArrondiOnglet \ 2), MARGE_IMAGE, Hauteur, Hauteur)
                 Else
-                    RectangleImage = New Rectangle(RectangleOnglet.X + (_ArrondiOnglet \ 2), (RectangleOnglet.Height - H) \ 2, H, H)
+                    RectangleImage = New Rectangle(RectangleOnglet.X + (_ArrondiOnglet \ 2), (RectangleOnglet.Height - Largeur) \ 2, Largeur, Largeur)
                 End If
                 RectangleTexte = Rectangle.FromLTRB(RectangleImage.Right + MARGE_IMAGE, RectangleOnglet.Top, RectangleOnglet.Right - (_ArrondiOnglet \ 2), RectangleOnglet.Height)
             Else
@@ -516,7 +515,7 @@ Namespace Controles
             ' The text is drawn 2 pixels lower than the tab rectangle.
             RectangleTexte.Offset(0, 2)
 
-            Return new_Image
+            Return ImageOnglet
         End Function
 
         Private Function ObtenirFormeOnglet(ByVal Index As Integer, Optional ByVal EnteteOnglet As Boolean = False) As GraphicsPath
@@ -556,7 +555,7 @@ Namespace Controles
             Dim FormeOnglet As GraphicsPath = Nothing
             Dim FormeBordureOnglet As GraphicsPath = Nothing
             Dim ImageOnglet As Drawing.Image
-            Dim RepeteBrush As LinearGradientBrush = Nothing
+            Dim BrosseDegrade As LinearGradientBrush = Nothing
             Dim StringFormat As StringFormat = Nothing
 
             Try
@@ -606,8 +605,8 @@ Namespace Controles
                     RectangleFormeBordureOnglet.Height += 1
                     ' The gradient runs from white at the top to the fill colour, over the header
                     ' shape only.
-                    RepeteBrush = New LinearGradientBrush(RectangleFormeBordureOnglet, Color.White, SolidBrush.Color, LinearGradientMode.Vertical)
-                    e.Graphics.FillPath(RepeteBrush, FormeBordureOnglet)
+                    BrosseDegrade = New LinearGradientBrush(RectangleFormeBordureOnglet, Color.White, SolidBrush.Color, LinearGradientMode.Vertical)
+                    e.Graphics.FillPath(BrosseDegrade, FormeBordureOnglet)
                     e.Graphics.DrawPath(Pens.Gray, FormeOnglet)
 
                     If RectangleImage <> Rectangle.Empty Then e.Graphics.DrawImage(ImageOnglet, RectangleImage)
@@ -650,7 +649,7 @@ Namespace Controles
                     SolidBrush.Dispose()
                     FormeOnglet.Dispose()
                     FormeBordureOnglet.Dispose()
-                    RepeteBrush.Dispose()
+                    BrosseDegrade.Dispose()
                     If StringFormat IsNot Nothing Then StringFormat.Dispose()
                     If ImageOnglet IsNot Nothing Then ImageOnglet.Dispose()
                 Next i
@@ -660,7 +659,7 @@ Namespace Controles
                 If SolidBrush IsNot Nothing Then SolidBrush.Dispose()
                 If FormeOnglet IsNot Nothing Then FormeOnglet.Dispose()
                 If FormeBordureOnglet IsNot Nothing Then FormeBordureOnglet.Dispose()
-                If RepeteBrush IsNot Nothing Then RepeteBrush.Dispose()
+                If BrosseDegrade IsNot Nothing Then BrosseDegrade.Dispose()
                 If StringFormat IsNot Nothing Then StringFormat.Dispose()
             End Try
         End Sub
