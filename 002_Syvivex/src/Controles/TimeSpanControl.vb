@@ -198,13 +198,13 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 		_FormatChamps.Clear()
 		Dim champs As FormatChamps
 		Dim PremierFormat As Boolean = True
-		Dim IsAddChampsNegatif As Boolean
+		Dim FinChamps As Boolean
 
 		If _AutoriserValeurNegatif = True Then _FormatChamps.Add(New FormatChamps(_ValeurNegative)) 'ajout du champs représentant les nombre negatif
 
 		'initialisation des champs
 		For compteurFormatChamps = 0 To _Format.Length - 1
-			IsAddChampsNegatif = False
+			FinChamps = False
 
 			'analyse caractère
 			If compteurFormatChamps = 0 OrElse _Format.Chars(compteurFormatChamps - 1) <> "\"c Then 'pas échappement (\)
@@ -215,12 +215,12 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 					' extra digits of earlier wide fields.
 					If IndexDebut = -1 Then FormatControl = _Format.Chars(compteurFormatChamps) : IndexDebut = compteurFormatChamps + TailleDureTimeSpan 'mémorisation caractère de type format
 				Else
-					IsAddChampsNegatif = True
+					FinChamps = True
 				End If
 			End If
 
 			'création nouveau champs par rapport du précédent
-			If IsAddChampsNegatif OrElse compteurFormatChamps = _Format.Length - 1 Then 'si la valeur est un caractère de champs
+			If FinChamps OrElse compteurFormatChamps = _Format.Length - 1 Then 'si la valeur est un caractère de champs
 				If IndexDebut <> -1 Then
 
 					' Leaves room for the leading "-" or space written by AfficherTexte.
@@ -304,7 +304,7 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 		' Previous value with its sign, so that ValueChanged is raised only on change.
 		Dim Valeur As TimeSpan = Value
 		_Valeur = TimeSpan.Zero
-		Dim Pf As Boolean = True
+		Dim PremierFormat As Boolean = True
 
 		For compteurFormat = 0 To _FormatChamps.Count - 1
 			If _FormatChamps.Item(compteurFormat).Nombre < _FormatChamps.Item(compteurFormat).NombreMin Then
@@ -321,28 +321,28 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 				End If
 			ElseIf _FormatChamps.Item(compteurFormat).Format = "h"c Then
 				_Valeur = _Valeur.Add(TimeSpan.FromHours(_FormatChamps.Item(compteurFormat).Nombre - Math.Floor(_Valeur.TotalHours)))
-				Pf = False
+				PremierFormat = False
 			ElseIf _FormatChamps.Item(compteurFormat).Format = "m"c Then
-				If Pf = False Then
+				If PremierFormat = False Then
 					_Valeur = _Valeur.Add(TimeSpan.FromMinutes(_FormatChamps.Item(compteurFormat).Nombre - (_Valeur.Minutes)))
 				Else
 					_Valeur = _Valeur.Add(TimeSpan.FromMinutes(_FormatChamps.Item(compteurFormat).Nombre - (Math.Floor(_Valeur.TotalMinutes))))
 				End If
-				Pf = False
+				PremierFormat = False
 			ElseIf _FormatChamps.Item(compteurFormat).Format = "s"c Then
-				If Pf = False Then
+				If PremierFormat = False Then
 					_Valeur = _Valeur.Add(TimeSpan.FromSeconds((_FormatChamps.Item(compteurFormat).Nombre) - (_Valeur.Seconds)))
 				Else
 					_Valeur = _Valeur.Add(TimeSpan.FromSeconds(_FormatChamps.Item(compteurFormat).Nombre - (Math.Floor(_Valeur.TotalSeconds))))
 				End If
-				Pf = False
+				PremierFormat = False
 			ElseIf _FormatChamps.Item(compteurFormat).Format = "f"c Then
 #Region "ms"
 				' These are the ticks for the fraction: 234 with three digits gives 234 × 10,000 =
 				' 2,340,000, replacing the sub-second ticks.
 				Dim ValeurMs As Integer = _FormatChamps.Item(compteurFormat).Nombre * (TimeSpan.TicksPerSecond \ CInt(Math.Pow(10, _FormatChamps.Item(compteurFormat).Taille)))
 				_Valeur = _Valeur.Add(TimeSpan.FromTicks((ValeurMs - (_Valeur.Ticks Mod TimeSpan.TicksPerSecond))))
-				Pf = False
+				PremierFormat = False
 #End Region
 			End If
 		Next
@@ -612,19 +612,19 @@ Public Class TimeSpanControl : Inherits DomainUpDown
 	''' </summary>
 	Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
 		If _LectureSeule = False Then
-			Dim IsChiffre As Integer
+			Dim Chiffre As Integer
 			Dim Champs As FormatChamps = _FormatChamps.Item(_Index)
 
 			' Typing shifts the digit in and keeps the last Taille - 1 digits. With width 2,
 			' typing 5 then 7 gives 57. Typing 3 next gives 73, which exceeds 59 for minutes and
 			' restarts as 3.
-			If Integer.TryParse(e.KeyChar, IsChiffre) Then
+			If Integer.TryParse(e.KeyChar, Chiffre) Then
 				'incrémente le champs actuel
-				Champs.Nombre = ((Champs.Nombre Mod CInt(Math.Pow(10, Champs.Taille - 1))) * 10) + IsChiffre
+				Champs.Nombre = ((Champs.Nombre Mod CInt(Math.Pow(10, Champs.Taille - 1))) * 10) + Chiffre
 
 				'si nouveau départ ou la valeur est hors limit
 				If _ResetNombreSaisie OrElse Champs.Nombre > Champs.NombreMax Then
-					Champs.Nombre = IsChiffre
+					Champs.Nombre = Chiffre
 				End If
 
 				Call CalculerValeur()
