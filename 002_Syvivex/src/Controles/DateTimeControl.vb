@@ -197,14 +197,14 @@ Namespace Controles
             Dim i As Integer
             Dim Index As Integer = -1
             Dim Taille As Integer = 0
-            Dim CacherChamps As Boolean
+            Dim FinChamps As Boolean
 
             Dim FormatChamps As Char
 
             _FormatChamps.Clear()
 
             For i = 0 To _Format.Length - 1
-                CacherChamps = False
+                FinChamps = False
 
                 ' A character right after a backslash is literal: it neither extends nor ends a
                 ' field.
@@ -221,7 +221,7 @@ Namespace Controles
                         End If
 
                     Else
-                        CacherChamps = True
+                        FinChamps = True
 
                     End If
 
@@ -229,7 +229,7 @@ Namespace Controles
 
                 ' A separator or the end of the format closes the current run. Only runs that
                 ' actually started are stored.
-                If CacherChamps OrElse i = _Format.Length - 1 Then
+                If FinChamps OrElse i = _Format.Length - 1 Then
 
                     If Index <> -1 Then
                         _FormatChamps.Add(New FormatChamps(FormatChamps, Index, Taille))
