@@ -185,7 +185,7 @@ Public Class ColorComboBox
 
     Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
         Dim RectTexte As Rectangle
-        Dim ItemImage As ColorItem
+        Dim ItemCouleur As ColorItem
         Dim sb As SolidBrush = Nothing
         Dim sf As StringFormat = Nothing
 
@@ -194,9 +194,9 @@ Public Class ColorComboBox
 
         Try
             If e.Index <> -1 Then
-                ItemImage = CType(Me.Items(e.Index), ColorItem)
+                ItemCouleur = CType(Me.Items(e.Index), ColorItem)
 
-                sb = New SolidBrush(Color.FromArgb(ItemImage.Id))
+                sb = New SolidBrush(Color.FromArgb(ItemCouleur.Id))
                 ' The swatch is 28 pixels wide with a 2 pixel margin. On a row starting at 0, the
                 ' swatch spans 2 to 30 and the text starts at 34.
                 RectTexte = New Rectangle(e.Bounds.Left + MARGES, e.Bounds.Top + MARGES, LARGEUR_COULEUR, e.Bounds.Height - (2 * MARGES))
@@ -207,7 +207,7 @@ Public Class ColorComboBox
 
                 If _UtiliserGdi Then
                     Dim Alignment As TextFormatFlags = TextFormatFlags.EndEllipsis Or TextFormatFlags.SingleLine Or TextFormatFlags.VerticalCenter
-                    TextRenderer.DrawText(e.Graphics, ItemImage.Valeur, e.Font, RectTexte, e.ForeColor, Alignment)
+                    TextRenderer.DrawText(e.Graphics, ItemCouleur.Valeur, e.Font, RectTexte, e.ForeColor, Alignment)
                 Else
                     sf = New StringFormat()
                     sf.Alignment = StringAlignment.Near
@@ -216,7 +216,7 @@ Public Class ColorComboBox
                     sf.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.LineLimit
                     sb.Dispose()
                     sb = New SolidBrush(e.ForeColor)
-                    e.Graphics.DrawString(ItemImage.Valeur, e.Font, sb, RectTexte, sf)
+                    e.Graphics.DrawString(ItemCouleur.Valeur, e.Font, sb, RectTexte, sf)
                 End If
             End If
         Catch
