@@ -124,7 +124,7 @@ Namespace Controles
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             Dim RectangleBordureTexte As Rectangle
-            Dim TexteHauteur As SizeF
+            Dim TailleTexte As SizeF
 
             Dim FormatTexte As StringFormat = Nothing
             Dim FlagsTexte As TextFormatFlags
@@ -135,52 +135,52 @@ Namespace Controles
                     e.Graphics.TextRenderingHint = TextRenderingHint.ClearTypeGridFit
 
                     If _UtiliserGdi Then
-                        TexteHauteur = TextRenderer.MeasureText(_Text, _TextFont)
+                        TailleTexte = TextRenderer.MeasureText(_Text, _TextFont)
                     Else
-                        TexteHauteur = e.Graphics.MeasureString(_Text, _TextFont)
+                        TailleTexte = e.Graphics.MeasureString(_Text, _TextFont)
                     End If
 
                     Dim ImageLargeur As Integer = 0
                     Dim ImageHauteur As Integer
 
-                    Dim _Image As Image
+                    Dim ImageAffichee As Image
                     If Me.Enabled Then
-                        _Image = Me._Image
+                        ImageAffichee = Me._Image
                     Else
-                        _Image = _ImageGris
+                        ImageAffichee = _ImageGris
                     End If
 
-                    If _Image IsNot Nothing Then
+                    If ImageAffichee IsNot Nothing Then
                         ' Up to 32×32 the image is drawn at its own size. Larger images are scaled
                         ' so the longer side is 32, for example 64×48 becomes 32×24.
-                        If _Image.Width <= 32 AndAlso _Image.Height <= 32 Then
+                        If ImageAffichee.Width <= 32 AndAlso ImageAffichee.Height <= 32 Then
                             ' Affichage image 1:1
-                            e.Graphics.DrawImage(_Image, 0, 0, _Image.Width, _Image.Height)
-                            ImageLargeur = _Image.Width
-                            ImageHauteur = _Image.Height
+                            e.Graphics.DrawImage(ImageAffichee, 0, 0, ImageAffichee.Width, ImageAffichee.Height)
+                            ImageLargeur = ImageAffichee.Width
+                            ImageHauteur = ImageAffichee.Height
 
                         Else
-                            If _Image.Width > _Image.Height Then
+                            If ImageAffichee.Width > ImageAffichee.Height Then
                                 ImageLargeur = 32
-                                ImageHauteur = CInt(_Image.Height / _Image.Width * 32)
+                                ImageHauteur = CInt(ImageAffichee.Height / ImageAffichee.Width * 32)
                             Else
                                 ImageHauteur = 32
-                                ImageLargeur = CInt(_Image.Width / _Image.Height * 32)
+                                ImageLargeur = CInt(ImageAffichee.Width / ImageAffichee.Height * 32)
                             End If
 
-                            e.Graphics.DrawImage(_Image, 0, 0, ImageLargeur, ImageHauteur)
+                            e.Graphics.DrawImage(ImageAffichee, 0, 0, ImageLargeur, ImageHauteur)
                         End If
                     End If
 
                     ' From here ImageHauteur is the title band height: the text height capped at
                     ' 32, whatever the image height.
-                    If TexteHauteur.Height <= 32 Then
-                        ImageHauteur = CInt(TexteHauteur.Height)
+                    If TailleTexte.Height <= 32 Then
+                        ImageHauteur = CInt(TailleTexte.Height)
                     Else
                         ImageHauteur = 32
                     End If
 
-                    RectangleBordureTexte = New Rectangle(ImageLargeur, 0, CInt(Math.Ceiling(TexteHauteur.Width)), ImageHauteur)
+                    RectangleBordureTexte = New Rectangle(ImageLargeur, 0, CInt(Math.Ceiling(TailleTexte.Width)), ImageHauteur)
 
                     ' Left = max(image width - 3, 13), Top = 1.5 × text height. For example, no
                     ' image and text height 15 give (13, 22, 13, 0), since CInt rounds 22.5 to
@@ -188,7 +188,7 @@ Namespace Controles
                     If _CalculerPadding Then
                         _CalculerPadding = False
                         ' Padding = Marge texte + Padding image
-                        Me.Padding = New Padding(Math.Max(RectangleBordureTexte.Left - MARGES, 13), CInt(TexteHauteur.Height * ESPACEMENT_TITRE), 13, 0)
+                        Me.Padding = New Padding(Math.Max(RectangleBordureTexte.Left - MARGES, 13), CInt(TailleTexte.Height * ESPACEMENT_TITRE), 13, 0)
                     End If
 
                     If _UtiliserGdi Then
