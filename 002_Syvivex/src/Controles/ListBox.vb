@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports Syvivex.Bibliotheque
 
 Namespace Controles
     ''' <summary>
