@@ -953,7 +953,7 @@ Namespace Controles
                 ' starts at 3276, and a break at 3300 keeps the text from 3302. With no break, the
                 ' cut falls at exactly 3276. A text shorter than that is dropped whole.
                 DebutLigne = Math.Min(Me.MaxLength \ 10, Me.Text.Length)
-                DebutLigne = Me.Text.IndexOf(ChrW(13) & ChrW(10), DebutLigne)
+                DebutLigne = Me.Text.IndexOf(vbCrLf, DebutLigne)
                 If DebutLigne <> -1 Then
                     DebutLigne += 2
                 Else
