@@ -251,42 +251,42 @@ Namespace Controles
 
             For i = 0 To _FormatChamps.Count - 1
 
-                If _FormatChamps((i)).Format = "d"c Then
-                    _FormatChamps((i)).Nombre = _Valeur.Day
-                    _FormatChamps((i)).NombreMin = 1
-                    _FormatChamps((i)).NombreMax = DateTime.DaysInMonth(_Valeur.Year, _Valeur.Month)
+                If _FormatChamps(i).Format = "d"c Then
+                    _FormatChamps(i).Nombre = _Valeur.Day
+                    _FormatChamps(i).NombreMin = 1
+                    _FormatChamps(i).NombreMax = DateTime.DaysInMonth(_Valeur.Year, _Valeur.Month)
 
-                ElseIf _FormatChamps((i)).Format = "M"c Then
-                    _FormatChamps((i)).Nombre = _Valeur.Month
-                    _FormatChamps((i)).NombreMin = 1
-                    _FormatChamps((i)).NombreMax = 12
+                ElseIf _FormatChamps(i).Format = "M"c Then
+                    _FormatChamps(i).Nombre = _Valeur.Month
+                    _FormatChamps(i).NombreMin = 1
+                    _FormatChamps(i).NombreMax = 12
 
-                ElseIf _FormatChamps((i)).Format = "y"c Then
-                    _FormatChamps((i)).Nombre = _Valeur.Year
-                    _FormatChamps((i)).NombreMin = 1
-                    _FormatChamps((i)).NombreMax = 9999
+                ElseIf _FormatChamps(i).Format = "y"c Then
+                    _FormatChamps(i).Nombre = _Valeur.Year
+                    _FormatChamps(i).NombreMin = 1
+                    _FormatChamps(i).NombreMax = 9999
 
-                ElseIf _FormatChamps((i)).Format = "H"c Then
-                    _FormatChamps((i)).Nombre = _Valeur.Hour
-                    _FormatChamps((i)).NombreMin = 0
-                    _FormatChamps((i)).NombreMax = 23
+                ElseIf _FormatChamps(i).Format = "H"c Then
+                    _FormatChamps(i).Nombre = _Valeur.Hour
+                    _FormatChamps(i).NombreMin = 0
+                    _FormatChamps(i).NombreMax = 23
 
-                ElseIf _FormatChamps((i)).Format = "m"c Then
-                    _FormatChamps((i)).Nombre = _Valeur.Minute
-                    _FormatChamps((i)).NombreMin = 0
-                    _FormatChamps((i)).NombreMax = 59
+                ElseIf _FormatChamps(i).Format = "m"c Then
+                    _FormatChamps(i).Nombre = _Valeur.Minute
+                    _FormatChamps(i).NombreMin = 0
+                    _FormatChamps(i).NombreMax = 59
 
-                ElseIf _FormatChamps((i)).Format = "s"c Then
-                    _FormatChamps((i)).Nombre = _Valeur.Second
-                    _FormatChamps((i)).NombreMin = 0
-                    _FormatChamps((i)).NombreMax = 59
+                ElseIf _FormatChamps(i).Format = "s"c Then
+                    _FormatChamps(i).Nombre = _Valeur.Second
+                    _FormatChamps(i).NombreMin = 0
+                    _FormatChamps(i).NombreMax = 59
 
-                ElseIf _FormatChamps((i)).Format = "f"c Then
+                ElseIf _FormatChamps(i).Format = "f"c Then
                     ' Example with Taille 3: 10,000,000 \ 1000 = 10,000 ticks per unit, so
                     ' 1,234,567 ticks into the second gives 123, and NombreMax is 999.
-                    _FormatChamps((i)).Nombre = (_Valeur.TimeOfDay.Ticks Mod TimeSpan.TicksPerSecond) \ (TimeSpan.TicksPerSecond \ CInt(10 ^ _FormatChamps((i)).Taille))
-                    _FormatChamps((i)).NombreMin = 0
-                    _FormatChamps((i)).NombreMax = CInt(10 ^ _FormatChamps((i)).Taille - 1)
+                    _FormatChamps(i).Nombre = (_Valeur.TimeOfDay.Ticks Mod TimeSpan.TicksPerSecond) \ (TimeSpan.TicksPerSecond \ CInt(10 ^ _FormatChamps(i).Taille))
+                    _FormatChamps(i).NombreMin = 0
+                    _FormatChamps(i).NombreMax = CInt(10 ^ _FormatChamps(i).Taille - 1)
                 End If
             Next
         End Sub
@@ -306,39 +306,39 @@ Namespace Controles
 
                 ' Wrapping does not carry into the next field. Minute 60 becomes 0, and hour -1
                 ' becomes 23, with the hour unchanged.
-                If _FormatChamps((i)).Nombre < _FormatChamps((i)).NombreMin Then
-                    _FormatChamps((i)).Nombre = _FormatChamps((i)).NombreMax
+                If _FormatChamps(i).Nombre < _FormatChamps(i).NombreMin Then
+                    _FormatChamps(i).Nombre = _FormatChamps(i).NombreMax
 
-                ElseIf _FormatChamps((i)).Nombre > _FormatChamps((i)).NombreMax Then
-                    _FormatChamps((i)).Nombre = _FormatChamps((i)).NombreMin
+                ElseIf _FormatChamps(i).Nombre > _FormatChamps(i).NombreMax Then
+                    _FormatChamps(i).Nombre = _FormatChamps(i).NombreMin
                 End If
 
-                If _FormatChamps((i)).Format = "d"c Then
+                If _FormatChamps(i).Format = "d"c Then
                     ' A month field placed before the day may already have shortened the month, so
                     ' the day is clamped to it: 31 then becomes 29 in February 2024.
-                    _Valeur = _Valeur.AddDays(Math.Min(_FormatChamps((i)).Nombre, DateTime.DaysInMonth(_Valeur.Year, _Valeur.Month)) - _Valeur.Day)
+                    _Valeur = _Valeur.AddDays(Math.Min(_FormatChamps(i).Nombre, DateTime.DaysInMonth(_Valeur.Year, _Valeur.Month)) - _Valeur.Day)
 
-                ElseIf _FormatChamps((i)).Format = "M"c Then
+                ElseIf _FormatChamps(i).Format = "M"c Then
                     ' AddMonths clamps the day, so 31 January set to month 2 becomes the last day
                     ' of February.
-                    _Valeur = _Valeur.AddMonths(_FormatChamps((i)).Nombre - _Valeur.Month)
+                    _Valeur = _Valeur.AddMonths(_FormatChamps(i).Nombre - _Valeur.Month)
 
-                ElseIf _FormatChamps((i)).Format = "y"c Then
-                    _Valeur = _Valeur.AddYears(_FormatChamps((i)).Nombre - _Valeur.Year)
+                ElseIf _FormatChamps(i).Format = "y"c Then
+                    _Valeur = _Valeur.AddYears(_FormatChamps(i).Nombre - _Valeur.Year)
 
-                ElseIf _FormatChamps((i)).Format = "H"c Then
-                    _Valeur = _Valeur.AddHours(_FormatChamps((i)).Nombre - _Valeur.Hour)
+                ElseIf _FormatChamps(i).Format = "H"c Then
+                    _Valeur = _Valeur.AddHours(_FormatChamps(i).Nombre - _Valeur.Hour)
 
-                ElseIf _FormatChamps((i)).Format = "m"c Then
-                    _Valeur = _Valeur.AddMinutes(_FormatChamps((i)).Nombre - _Valeur.Minute)
+                ElseIf _FormatChamps(i).Format = "m"c Then
+                    _Valeur = _Valeur.AddMinutes(_FormatChamps(i).Nombre - _Valeur.Minute)
 
-                ElseIf _FormatChamps((i)).Format = "s"c Then
-                    _Valeur = _Valeur.AddSeconds(_FormatChamps((i)).Nombre - _Valeur.Second)
+                ElseIf _FormatChamps(i).Format = "s"c Then
+                    _Valeur = _Valeur.AddSeconds(_FormatChamps(i).Nombre - _Valeur.Second)
 
-                ElseIf _FormatChamps((i)).Format = "f"c Then
+                ElseIf _FormatChamps(i).Format = "f"c Then
                     ' Replaces only the fraction of the second. With 3 digits, 123 becomes
                     ' 1,230,000 ticks, and finer ticks are dropped.
-                    Ticks = _FormatChamps((i)).Nombre * (TimeSpan.TicksPerSecond \ CInt(10 ^ _FormatChamps((i)).Taille))
+                    Ticks = _FormatChamps(i).Nombre * (TimeSpan.TicksPerSecond \ CInt(10 ^ _FormatChamps(i).Taille))
                     _Valeur = _Valeur.AddTicks(Ticks - (_Valeur.Ticks Mod TimeSpan.TicksPerSecond))
                 End If
             Next
@@ -401,7 +401,7 @@ Namespace Controles
                 End If
 
                 If _FormatChamps.Count <> 0 Then
-                    Me.Select(_FormatChamps((_Index)).IndexDebut, _FormatChamps((_Index)).Taille)
+                    Me.Select(_FormatChamps(_Index).IndexDebut, _FormatChamps(_Index).Taille)
                 End If
 
             Else
@@ -427,9 +427,9 @@ Namespace Controles
         Protected Overrides Sub OnMouseWheel(e As MouseEventArgs)
             If Not _LectureSeule Then
                 If e.Delta > 0 Then
-                    _FormatChamps((_Index)).Nombre += 1
+                    _FormatChamps(_Index).Nombre += 1
                 Else
-                    _FormatChamps((_Index)).Nombre -= 1
+                    _FormatChamps(_Index).Nombre -= 1
                 End If
 
                 CalculerValeur()
@@ -481,7 +481,7 @@ Namespace Controles
                 ' Picks the first field whose end is at or after ii. A click on a separator
                 ' selects the next field, and a click past the last field wraps to field 0 in
                 ' SelectionnerChamps.
-                While i < _FormatChamps.Count AndAlso ii > _FormatChamps((i)).IndexDebut + _FormatChamps((i)).Taille
+                While i < _FormatChamps.Count AndAlso ii > _FormatChamps(i).IndexDebut + _FormatChamps(i).Taille
                     i += 1
                 End While
 
@@ -521,19 +521,19 @@ Namespace Controles
 
                 Else
                     If e.KeyCode = Keys.Up Then
-                        _FormatChamps((_Index)).Nombre += 1
+                        _FormatChamps(_Index).Nombre += 1
                         CalculerValeur()
 
                     ElseIf e.KeyCode = Keys.Down Then
-                        _FormatChamps((_Index)).Nombre -= 1
+                        _FormatChamps(_Index).Nombre -= 1
                         CalculerValeur()
 
                     ElseIf e.KeyCode = Keys.Delete Then
-                        _FormatChamps((_Index)).Nombre = _FormatChamps((_Index)).NombreMin
+                        _FormatChamps(_Index).Nombre = _FormatChamps(_Index).NombreMin
                         CalculerValeur()
 
                     ElseIf e.KeyCode = Keys.Back Then
-                        _FormatChamps((_Index)).Nombre = _FormatChamps((_Index)).NombreMin
+                        _FormatChamps(_Index).Nombre = _FormatChamps(_Index).NombreMin
                         CalculerValeur()
 
                         _Index -= 1
@@ -570,7 +570,7 @@ Namespace Controles
         Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
             If Not _LectureSeule Then
                 Dim i As Integer
-                With _FormatChamps((_Index))
+                With _FormatChamps(_Index)
                     If Integer.TryParse(e.KeyChar, i) Then
                         .Nombre = ((.Nombre Mod CInt(10 ^ (.Taille - 1))) * 10) + i
                         If _ResetNombreSaisie OrElse (.Nombre > .NombreMax) Then
@@ -596,7 +596,7 @@ Namespace Controles
         Public Overrides Sub UpButton()
             If Not _LectureSeule Then
                 _ClicBouton = True
-                _FormatChamps((_Index)).Nombre += 1
+                _FormatChamps(_Index).Nombre += 1
                 CalculerValeur()
             End If
 
@@ -606,7 +606,7 @@ Namespace Controles
         Public Overrides Sub DownButton()
             If Not _LectureSeule Then
                 _ClicBouton = True
-                _FormatChamps((_Index)).Nombre -= 1
+                _FormatChamps(_Index).Nombre -= 1
                 CalculerValeur()
             End If
 
