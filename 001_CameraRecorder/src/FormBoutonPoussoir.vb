@@ -3,7 +3,6 @@ Imports System.Threading
 Imports Syvivex.Connexion.SerialPort
 
 Imports Syvivex.Controles
-Imports Syvivex.Constantes
 
 
 Public Class FormBoutonPoussoir

@@ -1,5 +1,4 @@
 Imports Syvivex.Controles
-Imports Syvivex.Enregistreur
 Imports Syvivex.Fonctions
 Imports Syvivex.Chronometre
 Imports System.Drawing.Drawing2D

@@ -4,10 +4,6 @@ Imports System.Threading
 Imports CameraRecorder.Camera
 
 Imports Syvivex
-Imports Syvivex.General
-Imports Syvivex.Langue
-Imports Syvivex.ApplicationWindows
-Imports Syvivex.VisioneuseLib
 
 #End Region
 

@@ -1,5 +1,4 @@
 Imports Syvivex.Fonctions
-Imports Syvivex.Genie
 
 ''' <summary>
 ''' Dialog that sets FormMain.FichierCamera.DateHeureSynchronisation in one of three ways, and shows

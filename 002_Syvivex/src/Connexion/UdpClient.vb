@@ -1,5 +1,4 @@
 Imports Syvivex.Connexion
-Imports Syvivex.ChronoRaceData
 
 Namespace Connexion
 Public Class UdpClient
