@@ -233,7 +233,7 @@ Public Class FichierCameraTests : Implements IDisposable
             f.dtDateHeureJour.Value = _Debut.AddSeconds(3)
             Appeler(f, "dtDateHeureJour_KeyDown", f.dtDateHeureJour, New KeyEventArgs(Keys.Enter)) : Verifier(16)
             f.tsTempsEcoule.Value = TimeSpan.FromSeconds(5)
-            Appeler(f, "tsTemps_KeyDown", f.tsTempsEcoule, New KeyEventArgs(Keys.Enter)) : Verifier(26)
+            Appeler(f, "tsTempsEcoule_KeyDown", f.tsTempsEcoule, New KeyEventArgs(Keys.Enter)) : Verifier(26)
 
             Appeler(f, "tbIndexImage_MouseWheel", f.tbIndexImage, New MouseEventArgs(MouseButtons.None, 0, 0, 0, -120)) : Verifier(27)
             Appeler(f, "tbIndexImage_MouseWheel", f.tbIndexImage, New MouseEventArgs(MouseButtons.None, 0, 0, 0, 120)) : Verifier(26)
@@ -365,7 +365,7 @@ Public Class FichierCameraTests : Implements IDisposable
                 Appeler(f, "ProcessCmdKey", New Message, Touches)
             Next
             f.tsTempsEcoule.Value = TimeSpan.FromSeconds(5)
-            Appeler(f, "tsTemps_KeyDown", f.tsTempsEcoule, New KeyEventArgs(Keys.Enter))
+            Appeler(f, "tsTempsEcoule_KeyDown", f.tsTempsEcoule, New KeyEventArgs(Keys.Enter))
             Appeler(f, "tbIndexImage_MouseWheel", f.tbIndexImage, New MouseEventArgs(MouseButtons.None, 0, 0, 0, -120))
             f.tsmiLecture.PerformClick()
             Attendre(500)

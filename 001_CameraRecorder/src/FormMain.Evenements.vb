@@ -62,7 +62,7 @@ Partial Public Class FormMain
         End If
     End Sub
 
-    Private Sub tsTemps_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tsTempsEcoule.KeyDown
+    Private Sub tsTempsEcoule_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tsTempsEcoule.KeyDown
         If Me.FichierCamera.EstOuvert AndAlso Me.FichierCamera.NombreImages <> 0 Then
             If e.KeyCode = Keys.Enter Then
                 AfficherImage(tsTempsEcoule.Value)
