@@ -431,12 +431,12 @@ Public Class Camera
                             End If
                             _NbImages += 1
                             _NbOctets += _TailleImage
-                            Dim _TempsEcoule As TimeSpan = _StopWatch.Elapsed
-                            Dim TempsEcouleDepuisDernierCalcul As TimeSpan = _TempsEcoule.Subtract(_SauvTempsEcoule)
+                            Dim TempsEcoule As TimeSpan = _StopWatch.Elapsed
+                            Dim TempsEcouleDepuisDernierCalcul As TimeSpan = TempsEcoule.Subtract(_SauvTempsEcoule)
                             If TempsEcouleDepuisDernierCalcul.TotalMilliseconds > 999 Then
                                 _ImagesParSeconde = _NbImages
                                 _OctetsParSeconde = _NbOctets
-                                _SauvTempsEcoule = _TempsEcoule
+                                _SauvTempsEcoule = TempsEcoule
                                 _NbImages = 0
                                 _NbOctets = 0
                             End If
@@ -451,9 +451,9 @@ Public Class Camera
                             _ImagesRecues.Clear()
 Suite:
                             If _RtspConnecte Then
-                                Dim TempsEcouleDepuisDernierGetParameter As TimeSpan = _TempsEcoule.Subtract(_RtspTempsEcouleTimeout)
+                                Dim TempsEcouleDepuisDernierGetParameter As TimeSpan = TempsEcoule.Subtract(_RtspTempsEcouleTimeout)
                                 If TempsEcouleDepuisDernierGetParameter.Seconds > _ConnexionRtsp.Timeout Then
-                                    _RtspTempsEcouleTimeout = _TempsEcoule
+                                    _RtspTempsEcouleTimeout = TempsEcoule
                                     EnvoyerCommandeRtsp(ConnexionRtsp.EnumCommande.GetParameter)
                                 End If
                             End If
