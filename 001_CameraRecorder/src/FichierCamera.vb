@@ -705,7 +705,7 @@ Public Class FichierCamera
 
 	End Sub
 
-	Private Sub EcrireImage(ByVal ImageRecue As Camera.ImageRecue, Optional ByVal Transpondeur As Integer = 0, Optional ByVal Flag As Enregistrement.EnumFlag = 0)
+	Private Sub EcrireImage(ByVal ImageRecue As Camera.ImageRecue, Optional ByVal Transpondeur As Integer = 0, Optional ByVal Flag As Enregistrement.EnumFlag = Enregistrement.EnumFlag.Aucun)
 
 		' Appends always seek to the end first, so a position moved by RechercherImage does not
 		' make a write overwrite existing images.
