@@ -472,7 +472,7 @@ Partial Public Class FormMain
 
         Dim Logo As Bitmap = New Bitmap(My.Resources.TorneTiaLogo)
         If Logo IsNot Nothing Then
-            ' The target logo width shrinks as zoom grows: at Zoom 100, 20000 / 100 gives 200
+            ' The target logo width shrinks as zoom grows: at Zoom 100 it is LARGEUR_LOGO, 200
             ' pixels.
             Dim TailleLogo As New Size(CInt(LARGEUR_LOGO * 100 / pbImage.Zoom), 9999)
             _Logo = Image.Redimensionner(Logo, TailleLogo, True, InterpolationMode.Default)
@@ -509,7 +509,7 @@ Partial Public Class FormMain
             BrushOmbre = New SolidBrush(Color.FromArgb(100, Color.Black))
             BrushTexte = New SolidBrush(Color.White)
 
-            ' At Zoom 100 the font is 1600 / 100 = 16 pixels.
+            ' At Zoom 100 the font is TAILLE_TEXTE, 16 pixels.
             FontDate = New Font(FontFamily.GenericMonospace, CSng(TAILLE_TEXTE * 100 / pbImage.Zoom), FontStyle.Bold, GraphicsUnit.Pixel)
             SizeF = g.MeasureString(DateHeure, FontDate)
 
